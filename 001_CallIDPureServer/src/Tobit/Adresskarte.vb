@@ -1,0 +1,554 @@
+Imports System.Xml
+
+Namespace Tobit
+''' <summary>
+''' A card from the address book. Number setters keep digits only, so stored numbers can be compared
+''' with digit-only caller numbers as plain strings. Name and address fields are stored as given.
+''' </summary>
+Public Class AdressKarte
+    Private _Privat As String
+    Private _Geschäftlich As String
+    Private _Mobil As String
+    Private _LokaleNebenstelle As String
+    Private _VoIPNummer As String
+    Private _VoIPAdresse As String
+    Private _VorName As String
+    Private _VorName2 As String
+    Private _NachName As String
+    Private _AngezeigterName As String
+    Private _Anrede As String
+    Private _Titel As String
+    Private _Firma As String
+    Private _Straße As String
+    Private _PLZ As String
+    Private _Ort As String
+    Private _Land As String
+    Private _BundesLand As String
+    Private _GeburtsDatum As String
+    Private _Website As String
+    Private _Email As String
+    Private _Email2 As String
+    Private _Fax As String
+    Private _Fax2 As String
+    Private _VoiceBox As String
+    Private _SMS As String
+    Private _Zusatz As String
+    Private _AdressBuch As String
+    Private _UncPfad As String
+
+    Public Property Privat() As String
+        Get
+            Return _Privat
+        End Get
+        Set(ByVal Value As String)
+            _Privat = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Geschäftlich() As String
+        Get
+            Return _Geschäftlich
+        End Get
+        Set(ByVal Value As String)
+            _Geschäftlich = NummerFiltern(Value)
+        End Set
+    End Property
+    ''' <summary>
+    ''' Declared without a type, so the property is Object. The setter's value is converted to
+    ''' String when it is handed to NummerFiltern.
+    ''' </summary>
+    Public Property LokaleNebenstelle()
+        Get
+            Return _LokaleNebenstelle
+        End Get
+        Set(ByVal Value)
+            _LokaleNebenstelle = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property VoIPNummer() As String
+        Get
+            Return _VoIPNummer
+        End Get
+        Set(ByVal Value As String)
+            _VoIPNummer = NummerFiltern(Value)
+        End Set
+    End Property
+    ''' <summary>
+    ''' Unlike the number fields, the VoIP address is kept unfiltered.
+    ''' </summary>
+    Public Property VoIPAdresse() As String
+        Get
+            Return _VoIPAdresse
+        End Get
+        Set(ByVal Value As String)
+            _VoIPAdresse = Value
+        End Set
+    End Property
+    Public Property Mobil() As String
+        Get
+            Return _Mobil
+        End Get
+        Set(ByVal Value As String)
+            _Mobil = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Vorname() As String
+        Get
+            Return _VorName
+        End Get
+        Set(ByVal Value As String)
+            _VorName = Value
+        End Set
+    End Property
+    Public Property Vorname2() As String
+        Get
+            Return _VorName2
+        End Get
+        Set(ByVal Value As String)
+            _VorName2 = Value
+        End Set
+    End Property
+    Public Property Nachname() As String
+        Get
+            Return _NachName
+        End Get
+        Set(ByVal Value As String)
+            _NachName = Value
+        End Set
+    End Property
+    Public Property Angezeigtername() As String
+        Get
+            Return _AngezeigterName
+        End Get
+        Set(ByVal Value As String)
+            _AngezeigterName = Value
+        End Set
+    End Property
+    Public Property Anrede() As String
+        Get
+            Return _Anrede
+        End Get
+        Set(ByVal Value As String)
+            _Anrede = Value
+        End Set
+    End Property
+    Public Property Titel() As String
+        Get
+            Return _Titel
+        End Get
+        Set(ByVal Value As String)
+            _Titel = Value
+        End Set
+    End Property
+    Public Property Firma() As String
+        Get
+            Return _Firma
+        End Get
+        Set(ByVal Value As String)
+            _Firma = Value
+        End Set
+    End Property
+    Public Property Straße() As String
+        Get
+            Return _Straße
+        End Get
+        Set(ByVal Value As String)
+            _Straße = Value
+        End Set
+    End Property
+    Public Property PLZ() As String
+        Get
+            Return _PLZ
+        End Get
+        Set(ByVal Value As String)
+            _PLZ = Value
+        End Set
+    End Property
+    Public Property Ort() As String
+        Get
+            Return _Ort
+        End Get
+        Set(ByVal Value As String)
+            _Ort = Value
+        End Set
+    End Property
+    Public Property Land() As String
+        Get
+            Return _Land
+        End Get
+        Set(ByVal Value As String)
+            _Land = Value
+        End Set
+    End Property
+    Public Property Bundesland() As String
+        Get
+            Return _BundesLand
+        End Get
+        Set(ByVal Value As String)
+            _BundesLand = Value
+        End Set
+    End Property
+    Public Property Geburtsdatum() As String
+        Get
+            Return _GeburtsDatum
+        End Get
+        Set(ByVal Value As String)
+            _GeburtsDatum = Value
+        End Set
+    End Property
+    Public Property Website() As String
+        Get
+            Return _Website
+        End Get
+        Set(ByVal Value As String)
+            _Website = Value
+        End Set
+    End Property
+    Public Property Email() As String
+        Get
+            Return _Email
+        End Get
+        Set(ByVal Value As String)
+            _Email = Value
+        End Set
+    End Property
+    Public Property Email2() As String
+        Get
+            Return _Email2
+        End Get
+        Set(ByVal Value As String)
+            _Email2 = Value
+        End Set
+    End Property
+    Public Property Fax() As String
+        Get
+            Return _Fax
+        End Get
+        Set(ByVal Value As String)
+            _Fax = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Fax2() As String
+        Get
+            Return _Fax2
+        End Get
+        Set(ByVal Value As String)
+            _Fax2 = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Voicebox() As String
+        Get
+            Return _VoiceBox
+        End Get
+        Set(ByVal Value As String)
+            _VoiceBox = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property SMS() As String
+        Get
+            Return _SMS
+        End Get
+        Set(ByVal Value As String)
+            _SMS = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Zusatz() As String
+        Get
+            Return _Zusatz
+        End Get
+        Set(ByVal Value As String)
+            _Zusatz = Value
+        End Set
+    End Property
+    Public Property Adressbuch() As String
+        Get
+            Return _AdressBuch
+        End Get
+        Set(ByVal Value As String)
+            _AdressBuch = Value
+        End Set
+    End Property
+    Public Property Uncpfad() As String
+        Get
+            Return _UncPfad
+        End Get
+        Set(ByVal Value As String)
+            _UncPfad = Value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Keeps each character IsNumeric accepts and drops the rest, e.g. "+49 (30) 123-45" becomes
+    ''' "493012345". Nothing and "" both give "" because VB compares Nothing with a string as "".
+    ''' Input without a single digit gives Nothing, which VB string comparison also treats as equal
+    ''' to "".
+    ''' </summary>
+    Public Function NummerFiltern(ByVal Value As String) As String
+        Dim ZahlenListe As String
+        If Value <> Nothing Then
+            Dim i As Integer
+            For i = 0 To Value.Length() - 1
+                If IsNumeric(Value.Chars(i)) Then
+                    ZahlenListe += Value.Chars(i)
+                End If
+            Next
+            Return ZahlenListe
+        Else
+            Return ""
+        End If
+    End Function
+    Public Sub New() ' Standartkonstruktor
+    End Sub
+    Public Sub New(ByVal MessageItem2 As DvApi32.MessageItem2) 'Konstruktur eines MessageItem2
+        LeseAdresse(MessageItem2)
+    End Sub
+    Public Sub New(ByVal XmlNode As XmlNode)
+        LeseAdresse(XmlNode)
+    End Sub
+
+    ''' <summary>
+    ''' Numbers go into attributes, all other fields into child elements. The element is created by
+    ''' xmlDoc but not attached, so the caller must append it. It can only be appended within that
+    ''' same document, because XmlDocument rejects nodes owned by another document.
+    ''' </summary>
+    Public Function GetNode(ByVal xmlDoc As XmlDocument) As XmlNode
+        Dim XmlNode As XmlElement
+
+        Dim XmlAdresskarte As XmlElement = xmlDoc.CreateElement("Adresskarte")
+        XmlAdresskarte.SetAttribute("Privat", Privat)
+        XmlAdresskarte.SetAttribute("Geschäftlich", Geschäftlich)
+        XmlAdresskarte.SetAttribute("Mobil", Mobil)
+        XmlAdresskarte.SetAttribute("Lokalenebenstelle", LokaleNebenstelle)
+        XmlAdresskarte.SetAttribute("VoIPNummer", VoIPNummer)
+        XmlAdresskarte.SetAttribute("VoIPAdresse", VoIPAdresse)
+
+        XmlNode = xmlDoc.CreateElement("Nachname")
+        XmlNode.InnerText = Nachname
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Vorname")
+        XmlNode.InnerText = Vorname
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("altVorname")
+        XmlNode.InnerText = Vorname2
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Angezeigtername")
+        XmlNode.InnerText = Angezeigtername
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Anrede")
+        XmlNode.InnerText = Anrede
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Titel")
+        XmlNode.InnerText = Titel
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Firma")
+        XmlNode.InnerText = Firma
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Strasse")
+        XmlNode.InnerText = Straße
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("PLZ")
+        XmlNode.InnerText = PLZ
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Ort")
+        XmlNode.InnerText = Ort
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Land")
+        XmlNode.InnerText = Land
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Bundesland")
+        XmlNode.InnerText = Bundesland
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Vorname")
+        XmlNode.InnerText = Vorname
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Geburtsdatum")
+        XmlNode.InnerText = Geburtsdatum
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Website")
+        XmlNode.InnerText = Website
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Email")
+        XmlNode.InnerText = Email
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Email2")
+        XmlNode.InnerText = Email2
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Fax")
+        XmlNode.InnerText = Fax
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Fax2")
+        XmlNode.InnerText = Fax2
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Voicebox")
+        XmlNode.InnerText = Voicebox
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("SMS")
+        XmlNode.InnerText = SMS
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Zusatz")
+        XmlNode.InnerText = Zusatz
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("Adressbuch")
+        XmlNode.InnerText = Adressbuch
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        XmlNode = xmlDoc.CreateElement("UncPfad")
+        XmlNode.InnerText = Uncpfad
+        XmlAdresskarte.AppendChild(XmlNode)
+
+        Return XmlAdresskarte
+    End Function
+    ''' <summary>
+    ''' Writes a UTF-16 file with a standalone declaration and an empty Adresskarten root. An
+    ''' existing file at the path is overwritten. The writers below rely on this root being the
+    ''' DocumentElement they append to.
+    ''' </summary>
+    Public Sub Dateierstellen(ByVal Dateipfad As String) 'Erstellt eine Leere XmlDatei mit minimalinhalt!
+
+        Dim xWriter As XmlTextWriter = New XmlTextWriter(Dateipfad, System.Text.Encoding.Unicode)
+
+        xWriter.WriteStartDocument(True)
+
+        xWriter.WriteStartElement("Adresskarten")
+
+        xWriter.WriteEndElement()
+
+        xWriter.WriteEndDocument()
+        xWriter.Flush()
+        xWriter.Close()
+    End Sub
+    ''' <summary>
+    ''' Loads the whole file, appends this card and saves it again, so cards already in the file are
+    ''' kept.
+    ''' </summary>
+    Public Sub SchreibeAdresse(ByVal Dateipfad As String) 'Schreibt Sich selbst in eine Xml Datei.
+
+        ' Without the file, Load would fail and there would be no root to append to.
+        If IO.File.Exists(Dateipfad) = False Then Dateierstellen(Dateipfad)
+        Dim xmlDoc As XmlDocument = New XmlDocument
+        xmlDoc.Load(Dateipfad)
+        Dim pNode As XmlNode
+        pNode = GetNode(xmlDoc)
+        xmlDoc.DocumentElement.AppendChild(pNode)
+        xmlDoc.Save(Dateipfad)
+    End Sub
+    ''' <summary>
+    ''' With Anhängen False an existing file is reset to an empty root first, so only this card is
+    ''' in it after saving. When the file does not exist the flag has no effect.
+    ''' </summary>
+    Public Sub SchreibeAdresse(ByVal Dateipfad As String, ByVal Anhängen As Boolean) 'Schreibt Sich selbst in eine Xml Datei.
+        Dim xmlDoc As New XmlDocument
+        If Not (IO.File.Exists(Dateipfad)) Then
+            Dateierstellen(Dateipfad)
+        Else
+            xmlDoc.Load(Dateipfad)
+            If Not (Anhängen) Then
+                xmlDoc.RemoveAll()
+                Dateierstellen(Dateipfad)
+            End If
+        End If
+        ' Reloads because the file may just have been created or reset above.
+        xmlDoc.Load(Dateipfad)
+        SchreibeAdresse(xmlDoc)
+        xmlDoc.Save(Dateipfad)
+    End Sub
+    ''' <summary>
+    ''' Only appends. The document must already have a root, and saving is left to the caller.
+    ''' </summary>
+    Public Sub SchreibeAdresse(ByVal xmlDoc As XmlDocument)
+        xmlDoc.DocumentElement.AppendChild(GetNode(xmlDoc))
+    End Sub
+    ''' <summary>
+    ''' Every attribute named here must be present. A missing one makes Attributes(...) return
+    ''' Nothing and the .Value access throw. Values go through the property setters, so number
+    ''' fields are filtered again on read.
+    ''' </summary>
+    Public Sub LeseAdresse(ByVal XmlNode As System.Xml.XmlNode) 'Bild das Element aus der Xml Datei aus.
+        Geschäftlich = XmlNode.Attributes("Geschäftlich").Value.ToString
+        Privat = XmlNode.Attributes("Privat").Value.ToString
+        Mobil = XmlNode.Attributes("Mobil").Value.ToString
+        LokaleNebenstelle = XmlNode.Attributes("Lokalenebenstelle").Value.ToString
+        VoIPNummer = XmlNode.Attributes("VoIPNumme").Value.ToString
+        VoIPAdresse = XmlNode.Attributes("VoIPAdresse").Value.ToString
+        Vorname = XmlNode.Attributes("Vorname").Value.ToString
+        Vorname2 = XmlNode.Attributes("VoIPAdresse2").Value.ToString
+        Nachname = XmlNode.Attributes("Nachname").Value.ToString
+        Angezeigtername = XmlNode.Attributes("Angezeigtername").Value.ToString
+        Anrede = XmlNode.Attributes("Anrede").Value.ToString
+        Titel = XmlNode.Attributes("Titel").Value.ToString
+        Firma = XmlNode.Attributes("Firma").Value.ToString
+        Straße = XmlNode.Attributes("Strasse").Value.ToString
+        PLZ = XmlNode.Attributes("PLZ").Value.ToString
+        Ort = XmlNode.Attributes("Ort").Value.ToString
+        Land = XmlNode.Attributes("Land").Value.ToString
+        Bundesland = XmlNode.Attributes("Bundesland").Value.ToString
+        Geburtsdatum = XmlNode.Attributes("Geburtsdatum").Value.ToString
+        Website = XmlNode.Attributes("Website").Value.ToString
+        Email = XmlNode.Attributes("Email").Value.ToString
+        Email2 = XmlNode.Attributes("Email2").Value.ToString
+        Fax = XmlNode.Attributes("Fax").Value.ToString
+        Fax2 = XmlNode.Attributes("Fax2").Value.ToString
+        Voicebox = XmlNode.Attributes("Voicebox").Value.ToString
+        SMS = XmlNode.Attributes("SMS").Value.ToString
+        Zusatz = XmlNode.Attributes("Zusatz").Value.ToString
+        Adressbuch = XmlNode.Attributes("Adressbuch").Value.ToString
+        Uncpfad = XmlNode.Attributes("UncPfad").Value.ToString
+    End Sub
+    ''' <summary>
+    ''' Exact string comparison against the stored digit-only numbers, so Nummer must be filtered
+    ''' the same way: "030 123" does not match a stored "030123". An empty Nummer matches any card
+    ''' whose compared field is empty. Or evaluates every comparison, and none of them has side
+    ''' effects.
+    ''' </summary>
+    Public Function CheckNummer(ByVal Nummer As String) As Boolean
+        'Überprüft, ob die Nummer in der Adresse enthalten ist.
+        If Privat = Nummer Or Geschäftlich = Nummer Or Mobil = Nummer Or VoIPNummer = Nummer Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+    ''' <summary>
+    ''' This overload also compares Fax and Fax2.
+    ''' </summary>
+    Public Function CheckNummer(ByVal Nummer As String, ByVal MitFaxNummern As Boolean) As Boolean
+        'Überprüft, ob die Nummer in der Adresse enthalten ist.
+        If Privat = Nummer Or Geschäftlich = Nummer Or Mobil = Nummer Or VoIPNummer = Nummer Or Fax = Nummer Or Fax2 = Nummer Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+    ''' <summary>
+    ''' This overload also compares Fax, Fax2, SMS and Voicebox.
+    ''' </summary>
+    Public Function CheckNummer(ByVal Nummer As String, ByVal MitFaxNummern As Boolean, ByVal MitSmsuVoice As Boolean) As Boolean
+        'Überprüft, ob die Nummer in der Adresse enthalten ist.
+        If Privat = Nummer Or Geschäftlich = Nummer Or Mobil = Nummer Or VoIPNummer = Nummer Or Fax = Nummer Or Fax2 = Nummer Or SMS = Nummer Or Voicebox = Nummer Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+End Class
+End Namespace

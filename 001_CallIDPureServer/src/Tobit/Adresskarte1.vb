@@ -1,0 +1,855 @@
+Imports DvApi32
+Imports System.Xml
+
+Namespace Tobit
+''' <summary>
+''' Holds one contact. The phone, fax, local extension and VoIP number setters pass their value
+''' through NummerFiltern, so those fields only ever hold digits, an empty string or Nothing.
+''' </summary>
+Public Class Adresskarte1
+#Region " 				Declarations "
+    Private _ID As String
+    Private _Vorname As String
+    Private _AltVorname As String
+    Private _NachName As String
+    Private _AngezeigterName As String
+    Private _Anrede As String
+    Private _Titel As String
+    Private _GeburtsDatum As String
+    Private _Firma As String
+    Private _Strasse As String
+    Private _PLZ As String
+    Private _Ort As String
+    Private _BundesLand As String
+    Private _Land As String
+    Private _WebSite As String
+    Private _GeschäftlichTel As String
+    Private _PrivatTel As String
+    Private _MobilTel As String
+    Private _LokaleNebenstelle As String
+    Private _VoIPNummer As String
+    Private _VoIPAdresse As String
+    Private _eMail As String
+    Private _alteMail As String
+    Private _Fax As String
+    Private _altFax As String
+    Private _VoiceBox As String
+    Private _SmsPager As String
+    Private _Zusatz As String
+    Private _Bild As String
+    Private _Pos As String
+
+    Private _SuchKat As String
+#End Region
+#Region " 				Properties "
+    Public Property [ID]() As String
+        Get
+            Return _ID
+        End Get
+        Set(ByVal Value As String)
+            _ID = Value
+        End Set
+    End Property
+    Public Property Vorname() As String
+        Get
+            Return _Vorname
+        End Get
+        Set(ByVal Value As String)
+            _Vorname = Value
+        End Set
+    End Property
+    Public Property Vorname2() As String
+        Get
+            Return _AltVorname
+        End Get
+        Set(ByVal Value As String)
+            _AltVorname = Value
+        End Set
+    End Property
+    Public Property Nachname() As String
+        Get
+            Return _NachName
+        End Get
+        Set(ByVal Value As String)
+            _NachName = Value
+        End Set
+    End Property
+    Public Property Angezeigtername() As String
+        Get
+            Return _AngezeigterName
+        End Get
+        Set(ByVal Value As String)
+            _AngezeigterName = Value
+        End Set
+    End Property
+    Public Property Anrede() As String
+        Get
+            Return _Anrede
+        End Get
+        Set(ByVal Value As String)
+            _Anrede = Value
+        End Set
+    End Property
+    Public Property Titel() As String
+        Get
+            Return _Titel
+        End Get
+        Set(ByVal Value As String)
+            _Titel = Value
+        End Set
+    End Property
+    Public Property Geburtsdatum() As String
+        Get
+            Return _GeburtsDatum
+        End Get
+        Set(ByVal Value As String)
+            _GeburtsDatum = Value
+        End Set
+    End Property
+    Public Property Firma() As String
+        Get
+            Return _Firma
+        End Get
+        Set(ByVal Value As String)
+            _Firma = Value
+        End Set
+    End Property
+    Public Property Strasse() As String
+        Get
+            Return _Strasse
+        End Get
+        Set(ByVal Value As String)
+            _Strasse = Value
+        End Set
+    End Property
+    Public Property PLZ() As String
+        Get
+            Return _PLZ
+        End Get
+        Set(ByVal Value As String)
+            _PLZ = Value
+        End Set
+    End Property
+    Public Property Ort() As String
+        Get
+            Return _Ort
+        End Get
+        Set(ByVal Value As String)
+            _Ort = Value
+        End Set
+    End Property
+    Public Property Bundesland() As String
+        Get
+            Return _BundesLand
+        End Get
+        Set(ByVal Value As String)
+            _BundesLand = Value
+        End Set
+    End Property
+    Public Property Land() As String
+        Get
+            Return _Land
+        End Get
+        Set(ByVal Value As String)
+            _Land = Value
+        End Set
+    End Property
+    Public Property Website() As String
+        Get
+            Return _WebSite
+        End Get
+        Set(ByVal Value As String)
+            _WebSite = Value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Every constructor assigns through this property rather than the field, so the filtering
+    ''' applies to numbers from the address book and from XML alike.
+    ''' </summary>
+    Public Property GeschäftlichTel() As String
+        Get
+            Return _GeschäftlichTel
+        End Get
+        Set(ByVal Value As String)
+            _GeschäftlichTel = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property PrivatTel() As String
+        Get
+            Return _PrivatTel
+        End Get
+        Set(ByVal Value As String)
+            _PrivatTel = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property MobilTel() As String
+        Get
+            Return _MobilTel
+        End Get
+        Set(ByVal Value As String)
+            _MobilTel = NummerFiltern(Value)
+        End Set
+    End Property
+
+    Public Property LokaleNebenstelle() As String
+        Get
+            Return _LokaleNebenstelle
+        End Get
+        Set(ByVal Value As String)
+            _LokaleNebenstelle = NummerFiltern(Value)
+        End Set
+    End Property
+
+    Public Property VoIPnummer() As String
+        Get
+            Return _VoIPNummer
+        End Get
+        Set(ByVal Value As String)
+            _VoIPNummer = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property VoIPadresse() As String
+        Get
+            Return _VoIPAdresse
+        End Get
+        Set(ByVal Value As String)
+            _VoIPAdresse = Value
+        End Set
+    End Property
+    Public Property Email() As String
+        Get
+            Return _eMail
+        End Get
+        Set(ByVal Value As String)
+            _eMail = Value
+        End Set
+    End Property
+    Public Property Email2() As String
+        Get
+            Return _alteMail
+        End Get
+        Set(ByVal Value As String)
+            _alteMail = Value
+        End Set
+    End Property
+    Public Property Fax() As String
+        Get
+            Return _Fax
+        End Get
+        Set(ByVal Value As String)
+            _Fax = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property Fax2() As String
+        Get
+            Return _altFax
+        End Get
+        Set(ByVal Value As String)
+            _altFax = NummerFiltern(Value)
+        End Set
+    End Property
+    Public Property VoiceBox() As String
+        Get
+            Return _VoiceBox
+        End Get
+        Set(ByVal Value As String)
+            _VoiceBox = Value
+        End Set
+    End Property
+    Public Property SmsPager() As String
+        Get
+            Return _SmsPager
+        End Get
+        Set(ByVal Value As String)
+            _SmsPager = Value
+        End Set
+    End Property
+    Public Property Zusatz() As String
+        Get
+            Return _Zusatz
+        End Get
+        Set(ByVal Value As String)
+            _Zusatz = Value
+        End Set
+    End Property
+    Public Property Bild() As String
+        Get
+            Return _Bild
+        End Get
+        Set(ByVal Value As String)
+            _Bild = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Declared without a type, so it returns Object. It holds the score from the last sucheNummer
+    ''' call as text (for example "3"), because _SuchKat is a String. It is Nothing until
+    ''' sucheNummer has run.
+    ''' </summary>
+    Public ReadOnly Property SuchKat()
+        Get
+            Return _SuchKat
+        End Get
+    End Property
+    Public Property Pos() As String
+        Get
+            Return _Pos
+        End Get
+        Set(ByVal Value As String)
+            _Pos = Value
+        End Set
+    End Property
+    ''' <summary>
+    ''' Keeps only digits and turns a leading "+49" into "0". For example, "+49 (30) 123-45" becomes
+    ''' "03012345". Only the exact "+49" prefix is rewritten, so "0049 30 1" keeps its digits as
+    ''' "0049301".
+    ''' </summary>
+    Public Function NummerFiltern(ByVal Value As String) As String
+        Dim Gefiltert As String
+        ' In VB, = Nothing is also true for "", so an empty input returns "" here.
+        If Not Value = Nothing Then
+            If Value.StartsWith("+49") Then
+                Value = Value.Remove(0, 3)
+                Value = "0" & Value
+            End If
+            Dim i As Integer
+            For i = 0 To Value.Length - 1
+                If IsNumeric(Value.Chars(i)) Then
+                    Gefiltert &= Value.Chars(i)
+                End If
+            Next
+            ' Gefiltert starts as Nothing, so an input with no digits at all returns Nothing
+            ' rather than "".
+            Return Gefiltert
+        Else
+            Return ""
+        End If
+
+    End Function
+
+#End Region
+
+#Region " 				Konstruktoren "
+    Public Sub New()
+
+    End Sub
+    ''' <summary>
+    ''' Fills the contact from an address book entry without picture or position. Phone fields pass
+    ''' through the filtering setters.
+    ''' </summary>
+    Public Sub New(ByVal Item As MessageItem2)
+        Dim File As Field
+
+        File = Item.Fields(MessageItem2.Msg2Fields.FileName)
+        ID = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
+        Vorname = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        Vorname2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        Nachname = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.ShowName)
+        Angezeigtername = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Salutation)
+        Anrede = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Title)
+        Titel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth)
+        Geburtsdatum = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Company)
+        Firma = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Street)
+        Strasse = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
+        PLZ = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Location)
+        Ort = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.State)
+        Bundesland = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Country)
+        Land = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.WebSite)
+        Website = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice)
+        GeschäftlichTel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile)
+        MobilTel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate)
+        PrivatTel = File.Value
+        ' These values are not read from the entry. They are set to "" so they are not left as
+        ' Nothing.
+        LokaleNebenstelle = ""
+        VoIPnummer = ""
+        VoIPadresse = ""
+        File = Item.Fields(MessageItem2.Msg2Fields.eMail)
+        Email = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.eMail2)
+        Email2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber)
+        Fax = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2)
+        Fax2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.VoiceBox)
+        VoiceBox = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.SMSNumber)
+        SmsPager = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Notes)
+        Zusatz = File.Value
+    End Sub
+    ''' <summary>
+    ''' Same field mapping as the constructor above, plus Pos from the record number and a picture
+    ''' path taken from the first attachment.
+    ''' </summary>
+    Public Sub New(ByVal Item As MessageItem2, ByVal Adresse As Address, ByVal DavidRoot As String)
+        Dim File As Field
+
+        File = Item.Fields(MessageItem2.Msg2Fields.FileName)
+        ID = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
+        Vorname = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        Vorname2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        Nachname = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.ShowName)
+        Angezeigtername = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Salutation)
+        Anrede = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Title)
+        Titel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth)
+        Geburtsdatum = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Company)
+        Firma = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Street)
+        Strasse = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
+        PLZ = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Location)
+        Ort = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.State)
+        Bundesland = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Country)
+        Land = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.WebSite)
+        Website = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice)
+        GeschäftlichTel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile)
+        MobilTel = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate)
+        PrivatTel = File.Value
+        LokaleNebenstelle = ""
+        VoIPnummer = ""
+        VoIPadresse = ""
+        File = Item.Fields(MessageItem2.Msg2Fields.eMail)
+        Email = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.eMail2)
+        Email2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber)
+        Fax = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2)
+        Fax2 = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.VoiceBox)
+        VoiceBox = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.SMSNumber)
+        SmsPager = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.Notes)
+        Zusatz = File.Value
+        File = Item.Fields(MessageItem2.Msg2Fields.RecNo)
+        Pos = File.Value
+        ' Any failure while reading attachments is swallowed. Bild then keeps whatever value it
+        ' had reached, and the rest of the contact is still built.
+        Try
+            If Item.Attachments.Count > 0 Then
+                ' Only the first attachment is checked. FileType is compared case-sensitively
+                ' against the upper-case names.
+                If Item.Attachments.Item(0).FileType = "GIF" Or Item.Attachments.Item(0).FileType = "JPG" Or Item.Attachments.Item(0).FileType = "BMP" Or Item.Attachments.Item(0).FileType = "PNG" Then
+
+                    Bild = Item.Attachments.Item(0)._Path
+                    Dim Archive As Boolean = False
+                    Dim BildArray() As String = Bild.Split("\")
+                    Dim NeueBild As String = DavidRoot
+                    For BildArrayCount As Integer = 0 To BildArray.Length - 1
+                        If BildArray(BildArrayCount).ToLower = "archive" Or Archive = True Then
+                            NeueBild &= "\" & BildArray(BildArrayCount)
+                            Archive = True
+                        End If
+                    Next
+                    Bild = NeueBild
+                End If
+            End If
+        Catch exp As Exception
+            ' Only a debug trace is written. The exception is not passed to the caller.
+            Debug.Print("boooooom")
+
+        End Try
+    End Sub
+    ''' <summary>
+    ''' Reads the contact from an XML file. Load throws if the file is missing or is not well-formed
+    ''' XML.
+    ''' </summary>
+    Public Sub New(ByVal Dateipfad As String)
+        Dim xmlDoc As New Xml.XmlDocument
+        With xmlDoc
+            .Load(Dateipfad)
+
+            Dim nodeList As XmlNodeList
+            Dim adkNod As XmlNode
+            nodeList = .GetElementsByTagName("Adresskarte")
+            ' Only the first Adresskarte element is used. If there is none, adkNod is Nothing and
+            ' the next line throws.
+            adkNod = nodeList.Item(0)
+            ' Every value is read as an attribute of that element. A missing attribute makes
+            ' Attributes(...) return Nothing, and .Value then throws. Pos is not read here and
+            ' stays Nothing.
+            ID = adkNod.Attributes("ID").Value.ToString
+            Vorname = adkNod.Attributes("Vorname").Value.ToString
+            Vorname2 = adkNod.Attributes("altVorname").Value.ToString
+            Nachname = adkNod.Attributes("Nachname").Value.ToString
+            Angezeigtername = adkNod.Attributes("Angezeigtername").Value.ToString
+            Anrede = adkNod.Attributes("Anrede").Value.ToString
+            Titel = adkNod.Attributes("Titel").Value.ToString
+            Geburtsdatum = adkNod.Attributes("Geburtsdatum").Value.ToString
+            Firma = adkNod.Attributes("Firma").Value.ToString
+            Strasse = adkNod.Attributes("Strasse").Value.ToString
+            PLZ = adkNod.Attributes("PLZ").Value.ToString
+            Ort = adkNod.Attributes("Ort").Value.ToString
+            Bundesland = adkNod.Attributes("Bundesland").Value.ToString
+            Land = adkNod.Attributes("Land").Value.ToString
+            Website = adkNod.Attributes("Website").Value.ToString
+            GeschäftlichTel = adkNod.Attributes("GeschäftlichTel").Value.ToString
+            MobilTel = adkNod.Attributes("MobilTel").Value.ToString
+            PrivatTel = adkNod.Attributes("PrivatTel").Value.ToString
+            VoIPnummer = adkNod.Attributes("VoIPNummer").Value.ToString
+            VoIPadresse = adkNod.Attributes("VoIPAdresse").Value.ToString
+            LokaleNebenstelle = adkNod.Attributes("Lokalenebenstelle").Value.ToString
+            Email = adkNod.Attributes("eMail").Value.ToString
+            Email2 = adkNod.Attributes("alteMail").Value.ToString
+            Fax = adkNod.Attributes("Fax").Value.ToString
+            Fax2 = adkNod.Attributes("altFax").Value.ToString
+            VoiceBox = adkNod.Attributes("VoiceBox").Value.ToString
+            SmsPager = adkNod.Attributes("SmsPager").Value.ToString
+            Zusatz = adkNod.Attributes("Zusatz").Value.ToString
+            Bild = adkNod.Attributes("Bild").Value.ToString
+            .Clone()
+            GC.Collect()
+        End With
+
+    End Sub
+#End Region
+#Region " 				Knoten "
+    ''' <summary>
+    ''' Builds a detached Adresskarte element owned by xmlDoc. The caller must append it to that
+    ''' same document. ID is written as an attribute, and all other values as child elements in this
+    ''' fixed order.
+    ''' </summary>
+    Public Function ErstelleNod(ByVal xmlDoc As System.Xml.XmlDocument) As XmlNode
+        Dim adkNod As XmlElement
+        Dim irgendwasdoof As XmlElement
+        adkNod = xmlDoc.CreateElement("Adresskarte")
+        adkNod.SetAttribute("ID", _ID)
+        irgendwasdoof = xmlDoc.CreateElement("Vorname")
+        irgendwasdoof.InnerText = Vorname
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("altVorname")
+        irgendwasdoof.InnerText = Vorname2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Nachname")
+        irgendwasdoof.InnerText = Nachname
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Angezeigtername")
+        irgendwasdoof.InnerText = Angezeigtername
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Anrede")
+        irgendwasdoof.InnerText = Anrede
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Titel")
+        irgendwasdoof.InnerText = Titel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Gebutsdatum")
+        irgendwasdoof.InnerText = Geburtsdatum
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Firma")
+        irgendwasdoof.InnerText = Firma
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Strasse")
+        irgendwasdoof.InnerText = Strasse
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("PLZ")
+        irgendwasdoof.InnerText = PLZ
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Ort")
+        irgendwasdoof.InnerText = Ort
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Bundesland")
+        irgendwasdoof.InnerText = Bundesland
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Land")
+        irgendwasdoof.InnerText = Land
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Website")
+        irgendwasdoof.InnerText = Website
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("GeschäftlichTel")
+        irgendwasdoof.InnerText = GeschäftlichTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("MobilTel")
+        irgendwasdoof.InnerText = MobilTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("PrivatTel")
+        irgendwasdoof.InnerText = PrivatTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoIPNummer")
+        irgendwasdoof.InnerText = VoIPnummer
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoIPAdresse")
+        irgendwasdoof.InnerText = VoIPadresse
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Lokalenebenstelle")
+        irgendwasdoof.InnerText = LokaleNebenstelle
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("eMail")
+        irgendwasdoof.InnerText = Email
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("alteMail")
+        irgendwasdoof.InnerText = Email2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Fax")
+        irgendwasdoof.InnerText = Fax
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("altFax")
+        irgendwasdoof.InnerText = Fax2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoiceBox")
+        irgendwasdoof.InnerText = VoiceBox
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("SmsPager")
+        irgendwasdoof.InnerText = SmsPager
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Zusatz")
+        irgendwasdoof.InnerText = Zusatz
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Bild")
+        irgendwasdoof.InnerText = Bild
+        adkNod.AppendChild(irgendwasdoof)
+        Return adkNod
+    End Function
+    ''' <summary>
+    ''' Same layout as the overload above, with Pos and the calling number added at the end. Nummer
+    ''' is written exactly as passed.
+    ''' </summary>
+    Public Function ErstelleNod(ByVal xmlDoc As System.Xml.XmlDocument, ByVal Nummer As String) As XmlNode
+        Dim adkNod As XmlElement
+        Dim irgendwasdoof As XmlElement
+        adkNod = xmlDoc.CreateElement("Adresskarte")
+        adkNod.SetAttribute("ID", _ID)
+        irgendwasdoof = xmlDoc.CreateElement("Vorname")
+        irgendwasdoof.InnerText = Vorname
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("altVorname")
+        irgendwasdoof.InnerText = Vorname2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Nachname")
+        irgendwasdoof.InnerText = Nachname
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Angezeigtername")
+        irgendwasdoof.InnerText = Angezeigtername
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Anrede")
+        irgendwasdoof.InnerText = Anrede
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Titel")
+        irgendwasdoof.InnerText = Titel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Gebutsdatum")
+        irgendwasdoof.InnerText = Geburtsdatum
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Firma")
+        irgendwasdoof.InnerText = Firma
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Strasse")
+        irgendwasdoof.InnerText = Strasse
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("PLZ")
+        irgendwasdoof.InnerText = PLZ
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Ort")
+        irgendwasdoof.InnerText = Ort
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Bundesland")
+        irgendwasdoof.InnerText = Bundesland
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Land")
+        irgendwasdoof.InnerText = Land
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Website")
+        irgendwasdoof.InnerText = Website
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("GeschäftlichTel")
+        irgendwasdoof.InnerText = GeschäftlichTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("MobilTel")
+        irgendwasdoof.InnerText = MobilTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("PrivatTel")
+        irgendwasdoof.InnerText = PrivatTel
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoIPNummer")
+        irgendwasdoof.InnerText = VoIPnummer
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoIPAdresse")
+        irgendwasdoof.InnerText = VoIPadresse
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Lokalenebenstelle")
+        irgendwasdoof.InnerText = LokaleNebenstelle
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("eMail")
+        irgendwasdoof.InnerText = Email
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("alteMail")
+        irgendwasdoof.InnerText = Email2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Fax")
+        irgendwasdoof.InnerText = Fax
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("altFax")
+        irgendwasdoof.InnerText = Fax2
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("VoiceBox")
+        irgendwasdoof.InnerText = VoiceBox
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("SmsPager")
+        irgendwasdoof.InnerText = SmsPager
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Zusatz")
+        irgendwasdoof.InnerText = Zusatz
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Bild")
+        irgendwasdoof.InnerText = Bild
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("Pos")
+        irgendwasdoof.InnerText = Pos
+        adkNod.AppendChild(irgendwasdoof)
+        irgendwasdoof = xmlDoc.CreateElement("RufendeNr")
+        irgendwasdoof.InnerText = Nummer
+        adkNod.AppendChild(irgendwasdoof)
+        Return adkNod
+    End Function
+#End Region
+#Region "                  Suchen "
+
+    ''' <summary>
+    ''' Scores Nummer against the office, private and mobile numbers and keeps the lowest score in
+    ''' _SuchKat. A lower score means a closer match. Nummer is used as passed, so it only lines up
+    ''' with stored numbers if it has the same digits-only, leading-"0" form the setters produce.
+    ''' </summary>
+    Public Function sucheNummer(ByVal Nummer As String) As Boolean
+        Debug.Print("suche nummer adresskarte")
+        ' Assigning an Integer to the String field stores "0". The comparison at the end converts
+        ' the text back to a number.
+        _SuchKat = 0
+        Dim kat1, kat2, kat3 As Integer
+        kat1 = PrüfeTelefonnummer(GeschäftlichTel, Nummer)
+        kat2 = PrüfeTelefonnummer(PrivatTel, Nummer)
+        kat3 = PrüfeTelefonnummer(MobilTel, Nummer)
+
+        ' This nesting yields the minimum of the three scores. When scores tie, the stored value
+        ' is the same whichever branch is taken.
+        If kat1 < kat2 Then
+            If kat1 < kat3 Then
+                _SuchKat = kat1
+            ElseIf kat3 < kat2 Then
+                _SuchKat = kat3
+            Else
+                _SuchKat = kat2
+            End If
+        Else
+            If kat2 < kat3 Then
+                _SuchKat = kat2
+            Else
+                _SuchKat = kat3
+            End If
+        End If
+        ' False only when the best score is exactly 10. Every other score, including 100, returns
+        ' True.
+        If Not _SuchKat = 10 Then
+            Return True
+        Else
+            Return False
+        End If
+    End Function
+    ''' <summary>
+    ''' Searches for the shorter number inside the longer one. It returns the position found, or -1.
+    ''' With equal lengths it returns 0 only if both are identical. An empty string is found at
+    ''' position 0 in any string.
+    ''' </summary>
+    Private Function CheckNummern(ByVal Nummer1 As String, ByVal Nummer2 As String) As Integer
+        If Nummer1.Length < Nummer2.Length Then
+            Return Nummer2.IndexOf(Nummer1)
+        Else
+            Return Nummer1.IndexOf(Nummer2)
+        End If
+    End Function
+    ''' <summary>
+    ''' Scoring rules. 100 means no match or an error. A score from 1 upward counts the digits left
+    ''' over when one number contains the other. 20, 30 and 40 mean a match after cutting 1, 2 or 3
+    ''' trailing digits from one side.
+    ''' </summary>
+    Private Function PrüfeTelefonnummer(ByVal nummer1 As String, ByVal nummer2 As String) As Integer
+
+        Try
+            ' = "" is also true for Nothing, so an unfiltered Nothing scores 100 here.
+            If nummer1 = "" Or nummer2 = "" Then
+                Return 100
+            End If
+            ' One number is a prefix of the other. For example, stored "030123" and incoming
+            ' "0301234567" give 10 - 6 + 1 = 5, and identical numbers give 1. If the stored number
+            ' is the longer one, the score drops to 0 or below. Stored "0301234567" and incoming
+            ' "030123" give -3, which wins the minimum in sucheNummer.
+            If CheckNummern(nummer1, nummer2) = 0 Then
+                If nummer1 < nummer2 Then
+                    Return nummer2.Length - nummer1.Length + 1
+                Else
+                    Return nummer2.Length - nummer1.Length + 1
+                End If
+            ElseIf CheckNummern(nummer1, nummer2) > 0 Then
+                ' One number appears inside the other but not at the start. If the stored number
+                ' is inside the incoming one, this counts the digits after it plus 1. For example,
+                ' "301234" inside "03012345" gives 8 - 1 - 6 + 1 = 2. If the incoming number is
+                ' the shorter one, IndexOf returns -1 and the result is incoming length - stored
+                ' length + 2. For example, "1234" inside "0301234" gives -1.
+                Return nummer2.Length - nummer2.IndexOf(nummer1) - nummer1.Length + 1
+            Else
+                ' There is no containment. The checks retry with trailing digits cut from either
+                ' side, and the first success decides the score. For example, stored "03012345"
+                ' and incoming "03012346" match once the incoming number loses its last digit,
+                ' which scores 20. A side cut down to "" always matches, so a one-digit incoming
+                ' number scores 20 against any stored number it does not occur in.
+                If CheckNummern(nummer1, nummer2.Remove(nummer2.Length - 1, 1)) >= 0 Then
+                    Return 20
+                ElseIf CheckNummern(nummer1.Remove(nummer1.Length - 1, 1), nummer2) >= 0 Then
+                    Return 20
+                ElseIf CheckNummern(nummer1, nummer2.Remove(nummer2.Length - 2, 2)) >= 0 Then
+                    Return 30
+                ElseIf CheckNummern(nummer1.Remove(nummer1.Length - 2, 2), nummer2) >= 0 Then
+                    Return 30
+                ElseIf CheckNummern(nummer1, nummer2.Remove(nummer2.Length - 3, 3)) >= 0 Then
+                    Return 40
+                ElseIf CheckNummern(nummer1.Remove(nummer1.Length - 3, 3), nummer2) >= 0 Then
+                    Return 40
+                Else
+                    Return 100
+
+                End If
+            End If
+        Catch exp As Exception
+            ' Remove throws when a number has fewer digits than are being cut. That case, and any
+            ' other exception, lands here as 100.
+            Return 100
+
+        End Try
+    End Function
+#End Region
+End Class
+End Namespace

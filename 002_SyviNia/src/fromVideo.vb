@@ -1,0 +1,6 @@
+''' <summary>
+''' Form with no members beyond its designer setup.
+''' </summary>
+Public Class fromVideo
+
+End Class
