@@ -75,7 +75,7 @@ Public Class Form1
 
             ' The MSN is the part of the file name before the first "~". "...\Tapi\21~x" gives
             ' "21"; a name without "~" is used whole.
-            MSN = Files(durchlauf).Split("\")
+            MSN = Files(durchlauf).Split("\"c, "/"c)
             Rufnummer2 = MSN(MSN.Length - 1)
             MSN = Rufnummer2.Split("~")
 
@@ -160,7 +160,7 @@ Public Class Form1
             ' Subfolders are named by number, and those above the licensed user count are removed.
             ' A folder name that isn't a number ends the loop for the remaining folders.
             For Each Ordner As String In System.IO.Directory.GetDirectories(tbTapiPfad.Text & "Call-ID Pure\")
-                StringArray = Ordner.Split("\")
+                StringArray = Ordner.Split("\"c, "/"c)
                 If CInt(StringArray(StringArray.Length - 1)) > CInt(lUser.Text) Then
                     System.IO.Directory.Delete(Ordner, True)
                 End If
@@ -383,7 +383,7 @@ Public Class Form1
         Dim StringArray2() As String
         Try
             For Each Ordner As String In System.IO.Directory.GetDirectories(tbTapiPfad.Text & "Call-ID Pure\")
-                StringArray2 = Ordner.Split("\")
+                StringArray2 = Ordner.Split("\"c, "/"c)
                 If CInt(StringArray2(StringArray2.Length - 1)) > CInt(lUser.Text) Then
                     System.IO.Directory.Delete(Ordner, True)
                 End If

@@ -515,6 +515,39 @@ Public Class AdressKarte
         Uncpfad = XmlNode.Attributes("UncPfad").Value.ToString
     End Sub
     ''' <summary>
+    ''' Fills the card from an address book entry with the fields Adresskarte1's constructor reads.
+    ''' Number fields pass through the filtering setters.
+    ''' </summary>
+    Public Sub LeseAdresse(ByVal Item As DvApi32.MessageItem2)
+        Vorname = Item.Fields(MessageItem2.Msg2Fields.FirstName).Value
+        Vorname2 = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
+        Nachname = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
+        Angezeigtername = Item.Fields(MessageItem2.Msg2Fields.ShowName).Value
+        Anrede = Item.Fields(MessageItem2.Msg2Fields.Salutation).Value
+        Titel = Item.Fields(MessageItem2.Msg2Fields.Title).Value
+        Geburtsdatum = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth).Value
+        Firma = Item.Fields(MessageItem2.Msg2Fields.Company).Value
+        Straße = Item.Fields(MessageItem2.Msg2Fields.Street).Value
+        PLZ = Item.Fields(MessageItem2.Msg2Fields.PostalCode).Value
+        Ort = Item.Fields(MessageItem2.Msg2Fields.Location).Value
+        Bundesland = Item.Fields(MessageItem2.Msg2Fields.State).Value
+        Land = Item.Fields(MessageItem2.Msg2Fields.Country).Value
+        Website = Item.Fields(MessageItem2.Msg2Fields.WebSite).Value
+        Geschäftlich = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice).Value
+        Mobil = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile).Value
+        Privat = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate).Value
+        LokaleNebenstelle = ""
+        VoIPNummer = ""
+        VoIPAdresse = ""
+        Email = Item.Fields(MessageItem2.Msg2Fields.eMail).Value
+        Email2 = Item.Fields(MessageItem2.Msg2Fields.eMail2).Value
+        Fax = Item.Fields(MessageItem2.Msg2Fields.FaxNumber).Value
+        Fax2 = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2).Value
+        Voicebox = Item.Fields(MessageItem2.Msg2Fields.VoiceBox).Value
+        SMS = Item.Fields(MessageItem2.Msg2Fields.SMSNumber).Value
+        Zusatz = Item.Fields(MessageItem2.Msg2Fields.Notes).Value
+    End Sub
+    ''' <summary>
     ''' Exact string comparison against the stored digit-only numbers, so Nummer must be filtered
     ''' the same way: "030 123" does not match a stored "030123". An empty Nummer matches any card
     ''' whose compared field is empty. Or evaluates every comparison, and none of them has side

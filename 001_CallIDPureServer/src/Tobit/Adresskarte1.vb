@@ -39,7 +39,7 @@ Public Class Adresskarte1
     Private _Bild As String
     Private _Pos As String
 
-    Private _SuchKat As String
+    Private _SuchKat As Integer
 #End Region
 #Region " 				Properties "
     Public Property [ID]() As String
@@ -283,7 +283,7 @@ Public Class Adresskarte1
 
     ''' <summary>
     ''' Declared without a type, so it returns Object. It holds the score from the last sucheNummer
-    ''' call as text (for example "3"), because _SuchKat is a String. It is Nothing until
+    ''' call as a number, so Adressbuch.sucheNummer compares scores by value. It is 0 until
     ''' sucheNummer has run.
     ''' </summary>
     Public ReadOnly Property SuchKat()
@@ -337,7 +337,7 @@ Public Class Adresskarte1
     ''' Fills the contact from an address book entry without picture or position. Phone fields pass
     ''' through the filtering setters.
     ''' </summary>
-    Public Sub New(ByVal Item As MessageItem2)
+    Public Sub New(ByVal Item As DvApi32.MessageItem2)
         Dim File As Field
 
         File = Item.Fields(MessageItem2.Msg2Fields.FileName)
@@ -400,7 +400,7 @@ Public Class Adresskarte1
     ''' Same field mapping as the constructor above, plus Pos from the record number and a picture
     ''' path taken from the first attachment.
     ''' </summary>
-    Public Sub New(ByVal Item As MessageItem2, ByVal Adresse As Address, ByVal DavidRoot As String)
+    Public Sub New(ByVal Item As DvApi32.MessageItem2, ByVal Adresse As Address, ByVal DavidRoot As String)
         Dim File As Field
 
         File = Item.Fields(MessageItem2.Msg2Fields.FileName)
@@ -746,8 +746,6 @@ Public Class Adresskarte1
     ''' </summary>
     Public Function sucheNummer(ByVal Nummer As String) As Boolean
         Debug.Print("suche nummer adresskarte")
-        ' Assigning an Integer to the String field stores "0". The comparison at the end converts
-        ' the text back to a number.
         _SuchKat = 0
         Dim kat1, kat2, kat3 As Integer
         kat1 = PrüfeTelefonnummer(GeschäftlichTel, Nummer)

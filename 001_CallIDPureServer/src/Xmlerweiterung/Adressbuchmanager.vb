@@ -113,10 +113,10 @@ Namespace Xmlerweiterung
             Dim nodes As XmlNodeList = _xmlDoc.GetElementsByTagName(Knotenname)
             For Each knoten In nodes
 
-                ' Every matching element must carry the attribute; if one lacks it, Item returns
+                ' Every matching element must carry the attribute; if one lacks it, the lookup returns
                 ' Nothing and reading Value throws. Items are appended to whatever the list box
                 ' already holds.
-                orgListbox.Items.Add(knoten.Attributes.Item(Attributname).Value.ToString)
+                orgListbox.Items.Add(knoten.Attributes(Attributname).Value.ToString)
 
             Next
 
@@ -143,7 +143,7 @@ Namespace Xmlerweiterung
 
             Dim nodes As XmlNodeList = _xmlDoc.GetElementsByTagName(Knotenname)
             For Each knoten In nodes
-                orgListbox.Items.Add(knoten.Attributes.Item(Attributname).Value.ToString)
+                orgListbox.Items.Add(knoten.Attributes(Attributname).Value.ToString)
             Next
 
             orgListbox.EndUpdate()
@@ -193,7 +193,7 @@ Namespace Xmlerweiterung
             Dim nodes As XmlNodeList = _xmlDoc.GetElementsByTagName(Knotenname)
 
             For Each knoten In nodes
-                VollliEinträgeRückgabe.Add(knoten.Attributes.Item(Attributname).Value.ToString)
+                VollliEinträgeRückgabe.Add(knoten.Attributes(Attributname).Value.ToString)
             Next
 
             GetNodeList = VollliEinträgeRückgabe
