@@ -128,6 +128,11 @@ Public Class Programm
     End Function
 
     Private Shared _Display As IntPtr = XOpenDisplay(IntPtr.Zero)
+    ' A window may vanish while it is searched; X errors are ignored instead of ending the process.
+    Private Delegate Function XFehler(ByVal Display As IntPtr, ByVal Fehler As IntPtr) As Integer
+    Private Shared _Fehler As XFehler = Function(Display, Fehler) 0
+    Private Shared _AlterFehler As IntPtr = XSetErrorHandler(_Fehler)
+    Private Declare Function XSetErrorHandler Lib "libX11.so.6" (ByVal Behandlung As XFehler) As IntPtr
     Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal Name As IntPtr) As IntPtr
     Private Declare Function XFlush Lib "libX11.so.6" (ByVal Display As IntPtr) As Integer
     Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (ByVal Display As IntPtr) As IntPtr

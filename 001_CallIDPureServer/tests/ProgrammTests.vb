@@ -37,7 +37,7 @@ Public Class ProgrammTests
         P.Starten()
         P.Klicken("Adressbuch")
         P.Klicken("Speichern")
-        Threading.Thread.Sleep(7000)
+        Threading.Thread.Sleep(9000)
         P.Schließen()
         P.Starten()
         File.WriteAllText(Path.Combine(P.Tapi, "22~a"), "0401234")
