@@ -7,6 +7,8 @@ Imports System.Runtime.InteropServices
 Public Class Programm
     Implements IDisposable
     Public Const Titel As String = "Call-ID Pure Server 1.8"
+    ' The test's output folder, which also holds the built program.
+    Private Shared ReadOnly Bin As String = Path.GetDirectoryName(New Uri(GetType(Programm).Assembly.CodeBase).LocalPath)
 
     Public ReadOnly Ordner As String = Neu("programm")
     Public ReadOnly DavidRoot As String = Beispielserver()
@@ -15,7 +17,6 @@ Public Class Programm
     Private _Prozess As Process
 
     Public Sub New()
-        Dim Bin As String = Path.GetDirectoryName(New Uri(GetType(Programm).Assembly.CodeBase).LocalPath)
         For Each Datei As String In New String() {"CallIDPureServer.exe", "CallIDPureServer.exe.config", "Stubs.dll", "System.Resources.Extensions.dll", "System.Memory.dll", "System.Buffers.dll", "System.Numerics.Vectors.dll", "System.Runtime.CompilerServices.Unsafe.dll"}
             File.Copy(Path.Combine(Bin, Datei), Path.Combine(Ordner, Datei))
         Next
@@ -33,7 +34,7 @@ Public Class Programm
 
     ''' <summary>A fresh copy of the sample server folder in stubs/.</summary>
     Public Shared Function Beispielserver() As String
-        Dim Quelle As String = Path.GetDirectoryName(New Uri(GetType(Programm).Assembly.CodeBase).LocalPath)
+        Dim Quelle As String = Bin
         Do Until Directory.Exists(Path.Combine(Quelle, "stubs/DavidServer"))
             Quelle = Path.GetDirectoryName(Quelle)
         Loop
@@ -79,14 +80,12 @@ Public Class Programm
     Public Sub Klicken(ByVal Name As String)
         Assert.True(Warten(Function() Fenster(Name) <> IntPtr.Zero, 15), Name & " erscheint nicht.")
         Dim Knopf As IntPtr = Fenster(Name)
-        Dim Root, Parent, Kinder As IntPtr
-        Dim Anzahl As Integer
-        XQueryTree(_Display, Knopf, Root, Parent, Kinder, Anzahl)
         ' A control's client area is the child window of the one that carries its text.
-        If Anzahl > 0 Then Knopf = Marshal.ReadIntPtr(Kinder, 0)
-        If Kinder <> IntPtr.Zero Then XFree(Kinder)
-        Senden(Knopf, 4, Root.ToInt64, 0, 0, 5L Or (5L << 32), 0, 1L << 32, 1) 'ButtonPress
-        Senden(Knopf, 5, Root.ToInt64, 0, 0, 5L Or (5L << 32), 0, 256L Or (1L << 32), 1) 'ButtonRelease
+        Dim Innen As IntPtr() = Kinder(Knopf)
+        If Innen.Length > 0 Then Knopf = Innen(0)
+        Dim Root As Long = XDefaultRootWindow(_Display).ToInt64
+        Senden(Knopf, 4, Root, 0, 0, 5L Or (5L << 32), 0, 1L << 32, 1) 'ButtonPress
+        Senden(Knopf, 5, Root, 0, 0, 5L Or (5L << 32), 0, 256L Or (1L << 32), 1) 'ButtonRelease
     End Sub
 
     ''' <summary>Sends an X event to a window: its type, then the words that follow the window.</summary>
@@ -106,25 +105,29 @@ Public Class Programm
     End Function
 
     Private Function Suche(ByVal Oben As IntPtr, ByVal Gesucht As String) As IntPtr
-        Dim Root, Parent, Kinder As IntPtr
-        Dim Anzahl As Integer
-        XQueryTree(_Display, Oben, Root, Parent, Kinder, Anzahl)
-        Try
-            For i As Integer = 0 To Anzahl - 1
-                Dim Kind As IntPtr = Marshal.ReadIntPtr(Kinder, i * IntPtr.Size)
-                Dim Name As IntPtr
-                If XFetchName(_Display, Kind, Name) <> 0 Then
-                    Dim Text As String = Marshal.PtrToStringAnsi(Name)
-                    XFree(Name)
-                    If Text = Gesucht Then Return Kind
-                End If
-                Dim Gefunden As IntPtr = Suche(Kind, Gesucht)
-                If Gefunden <> IntPtr.Zero Then Return Gefunden
-            Next
-        Finally
-            If Kinder <> IntPtr.Zero Then XFree(Kinder)
-        End Try
+        For Each Kind As IntPtr In Kinder(Oben)
+            Dim Name As IntPtr
+            If XFetchName(_Display, Kind, Name) <> 0 Then
+                Dim Text As String = Marshal.PtrToStringAnsi(Name)
+                XFree(Name)
+                If Text = Gesucht Then Return Kind
+            End If
+            Dim Gefunden As IntPtr = Suche(Kind, Gesucht)
+            If Gefunden <> IntPtr.Zero Then Return Gefunden
+        Next
         Return IntPtr.Zero
+    End Function
+
+    Private Function Kinder(ByVal Oben As IntPtr) As IntPtr()
+        Dim Root, Parent, Liste As IntPtr
+        Dim Anzahl As Integer
+        XQueryTree(_Display, Oben, Root, Parent, Liste, Anzahl)
+        Dim Ergebnis(Anzahl - 1) As IntPtr
+        For i As Integer = 0 To Anzahl - 1
+            Ergebnis(i) = Marshal.ReadIntPtr(Liste, i * IntPtr.Size)
+        Next
+        If Liste <> IntPtr.Zero Then XFree(Liste)
+        Return Ergebnis
     End Function
 
     Private Shared _Display As IntPtr = XOpenDisplay(IntPtr.Zero)
