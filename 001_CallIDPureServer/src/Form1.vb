@@ -15,6 +15,9 @@ Public Class Form1
 
     Dim Fehler As Boolean
 
+    ' Held for the program's whole run, so that the named mutex stays taken.
+    Dim Mutex As System.Threading.Mutex
+
     <STAThread()> Public Shared Sub Main()
         Application.Run(Form1)
     End Sub
@@ -56,20 +59,21 @@ Public Class Form1
             ' as "ohne Nummer".
             If Not (Rufnummer = "") Then
                 ' Example: ZEntfernen 1, ZHinzufügen True, Zeichen "0" turns "4930123" into
-                ' "930123" and then "0930123".
-                Rufnummer = Rufnummer.Remove(0, CInt(config.GetValue("ZEntfernen")))  'Rufnummer ab der 0 Stelle die Anzahl der Zeichen in den Settings entfernen
+                ' "930123" and then "0930123". A number shorter than ZEntfernen is cut to "".
+                Rufnummer = Rufnummer.Remove(0, Math.Min(CInt(config.GetValue("ZEntfernen")), Rufnummer.Length))  'Rufnummer ab der 0 Stelle die Anzahl der Zeichen in den Settings entfernen
                 If CBool(config.GetValue("ZHinzufügen")) Then                        'wenn Zeichen hinzugefügt werden sollen
                     Rufnummer = config.GetValue("Zeichen") & Rufnummer
                 End If
             End If
 
-            ' Retried until the file is gone, so the next tick cannot read the same call again.
-            ' Each failed attempt adds a log line.
+            ' Only a deleted file's call is handled, so the next tick cannot read the same call again.
+            ' A file that can't be deleted gets a log line and is tried again on the next tick.
             Do
                 Try
                     System.IO.File.Delete(Files(durchlauf))
                 Catch ex As Exception
                     lbHistory.Items.Insert(0, Now() & " " & ex.Message)
+                    Continue For
                 End Try
             Loop While (System.IO.File.Exists(Files(durchlauf)))
 
@@ -96,7 +100,6 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Fehler = False
-        Dim Mutex As System.Threading.Mutex
         Dim MutexIstErzeugt As Boolean
 
         Try
@@ -229,7 +232,8 @@ Public Class Form1
         ' The first load of the address books starts 5 seconds after the thread is started.
         Thread.Sleep(5000)
         Do While True
-            lbHistory.Items.Insert(0, Now() & " ----- Adressdaten werden aktualisiert -----")
+            ' This thread hands its log lines to the UI thread, which owns lbHistory.
+            lbHistory.BeginInvoke(New Action(Of Integer, Object)(AddressOf lbHistory.Items.Insert), 0, Now() & " ----- Adressdaten werden aktualisiert -----")
             Dim Manager As OES.Adressbuchmanager
             Dim AdressbuchAnzahl As Long
             Dim Pfadliste As New ArrayList
@@ -246,7 +250,7 @@ Public Class Form1
                 ' password are stored encrypted in the config.
                 Dim myAdressq As Object = AdressBuchListeInArbeit(i).AdressenAuslesen(lDavidRoot.Text, config.entschlüsseln(config.GetValue("User")), config.entschlüsseln(config.GetValue("Pw")))
                 If myAdressq = False Then
-                    lbHistory.Items.Insert(0, Now() & " ----- Adressbuch Nummer " & i & " konnte nicht komplett ausgelesen werden -----")
+                    lbHistory.BeginInvoke(New Action(Of Integer, Object)(AddressOf lbHistory.Items.Insert), 0, Now() & " ----- Adressbuch Nummer " & i & " konnte nicht komplett ausgelesen werden -----")
                 End If
                 GC.Collect()
             Next
@@ -261,7 +265,7 @@ Public Class Form1
                 AdressbuchAnzahl = AdressbuchAnzahl + AdressbuchListe(i).AdressKarten.count
             Next
 
-            lbHistory.Items.Insert(0, Now() & " Es wurden " & AdressbuchAnzahl & " Adressen aus " & AdressbuchListe.Count & " Adressbücher eingelesen")
+            lbHistory.BeginInvoke(New Action(Of Integer, Object)(AddressOf lbHistory.Items.Insert), 0, Now() & " Es wurden " & AdressbuchAnzahl & " Adressen aus " & AdressbuchListe.Count & " Adressbücher eingelesen")
 
             config.Open()
             ' The interval is in hours: 0.5 waits 30 minutes. With 0 the thread ends after a
@@ -429,7 +433,7 @@ Public Class Form1
                         Writer.WriteLine(lbHistory.Items(i))
                     Next
                 Catch ex As Exception
-                    MsgBox(ex)
+                    MsgBox(ex.Message)
                 Finally
                     If Writer Is Nothing Then
                     Else

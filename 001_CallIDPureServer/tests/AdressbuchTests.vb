@@ -44,6 +44,20 @@ Public Class AdressbuchTests
         Assert.Equal("Meier & Söhne", Karte.Firma)
         Assert.Equal("4989555100", Karte.Geschäftlich)
         Assert.Equal("0897654321", Karte.Privat)
+
+        ' The whole address book written as card nodes and read back, one card per entry.
+        Dim Liste As New AdressKartenListe
+        Dim Datei As String = Path.Combine(Tapi, "liste.xml")
+        Liste.AdressbuchEinlesen(Path.Combine(DavidRoot, "archive/Kunden"))
+        Liste.SchreibeAdressen(Datei)
+        Dim Doc As New Xml.XmlDocument
+        Doc.Load(Datei)
+        Dim Gelesen As New List(Of String)
+        For Each Knoten As Xml.XmlNode In Doc.DocumentElement.ChildNodes
+            Karte = New AdressKarte(Knoten)
+            Gelesen.Add(Karte.Angezeigtername & ": " & Karte.Vorname & " " & Karte.Privat)
+        Next
+        Assert.Equal(New String() {"Schmidt, Anna: Anna ", "Meier, Bernd: Bernd 0897654321", "Wolf, Clara: Clara 0403344556"}, Gelesen)
     End Sub
 
     <Fact>
@@ -66,6 +80,8 @@ Public Class AdressbuchTests
             Assert.Equal("0991", Karte(Client, "23_1", "RufendeNr"))
             Assert.Equal("ohne Nummer", Karte(Client, "24_1", "RufendeNr"))
             Assert.Equal("Meier, Bernd", Karte(Client, "25_1", "Angezeigtername"))
+            Dim Gelesen As New Adresskarte1(Path.Combine(Tapi, Client & "/21_1.xml"))
+            Assert.Equal("Schmidt, Anna: 0301234567  01712345678", Eintrag(Gelesen))
         Next
         Assert.False(Directory.Exists(Path.Combine(Tapi, "3")))
     End Sub
@@ -80,7 +96,7 @@ Public Class AdressbuchTests
             Karten.AdressKarten.Add(Karte1)
         Next
         Assert.True(Karten.sucheNummer("0301234567", "21", Tapi, 1, True))
-        Assert.Equal("030123", Karte(1, "21_1", "Angezeigtername"))
+        Assert.Equal("03012345678", Karte(1, "21_1", "Angezeigtername"))
 
         Assert.False(Karten.sucheNummer("0897654321", "22", Tapi, 1, True))
         Assert.Equal("Unbekannt", Karte(1, "22_1", "Angezeigtername"))

@@ -24,8 +24,31 @@ Public Class ProgrammTests
             File.WriteAllText(Path.Combine(P.Tapi, Name), "49301234567" & vbCrLf)
             Assert.True(Programm.Warten(Function() Not File.Exists(Path.Combine(P.Tapi, Name)), 15), Name & " bleibt liegen.")
         Next
+        ' A number shorter than the digits to cut loses them all.
+        File.WriteAllText(Path.Combine(P.Tapi, "23~a"), "5")
+        Assert.True(Programm.Warten(Function() Not File.Exists(Path.Combine(P.Tapi, "23~a")), 15), "23~a bleibt liegen.")
         P.Schließen()
         Assert.Single(File.ReadAllLines(Log), Function(z) z.EndsWith(" Anruf von 0301234567 für MSN 21"))
+        Assert.Contains(File.ReadAllLines(Log), Function(z) z.EndsWith(" Anruf von 0 für MSN 23"))
+    End Sub
+
+    <Fact>
+    Public Sub AnrufdateiDieNichtGelöschtWerdenKann()
+        Dim Log As String = Path.Combine(P.Ordner, "verlauf.log")
+        Dim Datei As String = Path.Combine(P.Tapi, "26~a")
+        P.Config.SetValue("log", Log)
+        File.WriteAllText(Datei, "0401234")
+        Process.Start("chattr", "+i """ & Datei & """").WaitForExit()
+        Try
+            P.Starten()
+            Threading.Thread.Sleep(7000)
+            P.Schließen()
+        Finally
+            Process.Start("chattr", "-i """ & Datei & """").WaitForExit()
+        End Try
+        Dim Zeilen As String() = File.ReadAllLines(Log)
+        Assert.Contains(Zeilen, Function(z) z.Contains("26~a"))
+        Assert.DoesNotContain(Zeilen, Function(z) z.Contains(" Anruf von "))
     End Sub
 
     <Fact>

@@ -21,6 +21,7 @@ Public Class Grafik
         Dim r As New Rectangle(0, 0, Fenster.Width, Fenster.Height)
         Dim Farbverlauf As New LinearGradientBrush(r, Farbe1, Farbe2, Richtung)
         e.Graphics.FillRectangle(Farbverlauf, r)
+        Farbverlauf.Dispose()
     End Sub
     'Abrunden eines Steuerelementes.
     Public Shared Sub Abrunden(ByVal Objekt As Object, ByVal x As Integer, ByVal y As Integer, ByVal width As Integer, ByVal height As Integer, ByVal radius As Integer)

@@ -12,10 +12,10 @@ Public Class Sound
 #Region "API-Aufrufe"
 
     'API-Call zum Senden von Steuerzeichen
-    Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As Long, ByVal hwndCallback As Long) As Long
+    Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As IntPtr) As Integer
 
     'API-Call zum Konvertieren, wichtig wegen langem Datei-Pfad
-    Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Long) As Long
+    Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As String, ByVal lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
 #End Region
 
 #Region "API-Wrappers für mciSendString()"
@@ -37,7 +37,6 @@ Public Class Sound
 
         'Get short-filename
         lRes = GetShortPathName(sFile, sShortPathName, Len(sShortPathName))
-        ' The short form keeps spaces in the path from splitting the space-separated MCI command.
         ' If no Chr(0) is found, Left fails, the statement is skipped and sFile stays as passed.
         sFile = Left(sShortPathName, InStr(sShortPathName, Chr(0)) - 1)
 
@@ -46,7 +45,8 @@ Public Class Sound
         sDevType = mciGetType(sFile, bVideo)
 
         'Open file
-        sCommand = "open " & sFile & " type " & sDevType & " alias TempMCI"
+        ' The quotes keep spaces in the path from splitting the space-separated MCI command.
+        sCommand = "open """ & sFile & """ type " & sDevType & " alias TempMCI"
         sReturnString = 0
         lRes = mciSendString(sCommand, sReturnString, 0, 0)
 

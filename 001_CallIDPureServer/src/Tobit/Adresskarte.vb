@@ -479,40 +479,40 @@ Public Class AdressKarte
         xmlDoc.DocumentElement.AppendChild(GetNode(xmlDoc))
     End Sub
     ''' <summary>
-    ''' Every attribute named here must be present. A missing one makes Attributes(...) return
-    ''' Nothing and the .Value access throw. Values go through the property setters, so number
-    ''' fields are filtered again on read.
+    ''' Reads a node as GetNode writes it: the numbers from attributes, the other fields from child
+    ''' elements. A missing attribute or element makes the lookup return Nothing and the access
+    ''' throw. Values go through the property setters, so number fields are filtered again on read.
     ''' </summary>
     Public Sub LeseAdresse(ByVal XmlNode As System.Xml.XmlNode) 'Bild das Element aus der Xml Datei aus.
         Geschäftlich = XmlNode.Attributes("Geschäftlich").Value.ToString
         Privat = XmlNode.Attributes("Privat").Value.ToString
         Mobil = XmlNode.Attributes("Mobil").Value.ToString
         LokaleNebenstelle = XmlNode.Attributes("Lokalenebenstelle").Value.ToString
-        VoIPNummer = XmlNode.Attributes("VoIPNumme").Value.ToString
+        VoIPNummer = XmlNode.Attributes("VoIPNummer").Value.ToString
         VoIPAdresse = XmlNode.Attributes("VoIPAdresse").Value.ToString
-        Vorname = XmlNode.Attributes("Vorname").Value.ToString
-        Vorname2 = XmlNode.Attributes("VoIPAdresse2").Value.ToString
-        Nachname = XmlNode.Attributes("Nachname").Value.ToString
-        Angezeigtername = XmlNode.Attributes("Angezeigtername").Value.ToString
-        Anrede = XmlNode.Attributes("Anrede").Value.ToString
-        Titel = XmlNode.Attributes("Titel").Value.ToString
-        Firma = XmlNode.Attributes("Firma").Value.ToString
-        Straße = XmlNode.Attributes("Strasse").Value.ToString
-        PLZ = XmlNode.Attributes("PLZ").Value.ToString
-        Ort = XmlNode.Attributes("Ort").Value.ToString
-        Land = XmlNode.Attributes("Land").Value.ToString
-        Bundesland = XmlNode.Attributes("Bundesland").Value.ToString
-        Geburtsdatum = XmlNode.Attributes("Geburtsdatum").Value.ToString
-        Website = XmlNode.Attributes("Website").Value.ToString
-        Email = XmlNode.Attributes("Email").Value.ToString
-        Email2 = XmlNode.Attributes("Email2").Value.ToString
-        Fax = XmlNode.Attributes("Fax").Value.ToString
-        Fax2 = XmlNode.Attributes("Fax2").Value.ToString
-        Voicebox = XmlNode.Attributes("Voicebox").Value.ToString
-        SMS = XmlNode.Attributes("SMS").Value.ToString
-        Zusatz = XmlNode.Attributes("Zusatz").Value.ToString
-        Adressbuch = XmlNode.Attributes("Adressbuch").Value.ToString
-        Uncpfad = XmlNode.Attributes("UncPfad").Value.ToString
+        Vorname = XmlNode("Vorname").InnerText
+        Vorname2 = XmlNode("altVorname").InnerText
+        Nachname = XmlNode("Nachname").InnerText
+        Angezeigtername = XmlNode("Angezeigtername").InnerText
+        Anrede = XmlNode("Anrede").InnerText
+        Titel = XmlNode("Titel").InnerText
+        Firma = XmlNode("Firma").InnerText
+        Straße = XmlNode("Strasse").InnerText
+        PLZ = XmlNode("PLZ").InnerText
+        Ort = XmlNode("Ort").InnerText
+        Land = XmlNode("Land").InnerText
+        Bundesland = XmlNode("Bundesland").InnerText
+        Geburtsdatum = XmlNode("Geburtsdatum").InnerText
+        Website = XmlNode("Website").InnerText
+        Email = XmlNode("Email").InnerText
+        Email2 = XmlNode("Email2").InnerText
+        Fax = XmlNode("Fax").InnerText
+        Fax2 = XmlNode("Fax2").InnerText
+        Voicebox = XmlNode("Voicebox").InnerText
+        SMS = XmlNode("SMS").InnerText
+        Zusatz = XmlNode("Zusatz").InnerText
+        Adressbuch = XmlNode("Adressbuch").InnerText
+        Uncpfad = XmlNode("UncPfad").InnerText
     End Sub
     ''' <summary>
     ''' Fills the card from an address book entry with the fields Adresskarte1's constructor reads.
@@ -520,7 +520,7 @@ Public Class AdressKarte
     ''' </summary>
     Public Sub LeseAdresse(ByVal Item As DvApi32.MessageItem2)
         Vorname = Item.Fields(MessageItem2.Msg2Fields.FirstName).Value
-        Vorname2 = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
+        Vorname2 = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial).Value
         Nachname = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
         Angezeigtername = Item.Fields(MessageItem2.Msg2Fields.ShowName).Value
         Anrede = Item.Fields(MessageItem2.Msg2Fields.Salutation).Value
@@ -529,7 +529,7 @@ Public Class AdressKarte
         Firma = Item.Fields(MessageItem2.Msg2Fields.Company).Value
         Straße = Item.Fields(MessageItem2.Msg2Fields.Street).Value
         PLZ = Item.Fields(MessageItem2.Msg2Fields.PostalCode).Value
-        Ort = Item.Fields(MessageItem2.Msg2Fields.Location).Value
+        Ort = Item.Fields(MessageItem2.Msg2Fields.City).Value
         Bundesland = Item.Fields(MessageItem2.Msg2Fields.State).Value
         Land = Item.Fields(MessageItem2.Msg2Fields.Country).Value
         Website = Item.Fields(MessageItem2.Msg2Fields.WebSite).Value

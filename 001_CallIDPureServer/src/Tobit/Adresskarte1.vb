@@ -344,7 +344,7 @@ Public Class Adresskarte1
         ID = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
         Vorname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        File = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial)
         Vorname2 = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.LastName)
         Nachname = File.Value
@@ -362,7 +362,7 @@ Public Class Adresskarte1
         Strasse = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
         PLZ = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Location)
+        File = Item.Fields(MessageItem2.Msg2Fields.City)
         Ort = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.State)
         Bundesland = File.Value
@@ -407,7 +407,7 @@ Public Class Adresskarte1
         ID = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
         Vorname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
+        File = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial)
         Vorname2 = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.LastName)
         Nachname = File.Value
@@ -425,7 +425,7 @@ Public Class Adresskarte1
         Strasse = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
         PLZ = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Location)
+        File = Item.Fields(MessageItem2.Msg2Fields.City)
         Ort = File.Value
         File = Item.Fields(MessageItem2.Msg2Fields.State)
         Bundesland = File.Value
@@ -500,38 +500,38 @@ Public Class Adresskarte1
             ' Only the first Adresskarte element is used. If there is none, adkNod is Nothing and
             ' the next line throws.
             adkNod = nodeList.Item(0)
-            ' Every value is read as an attribute of that element. A missing attribute makes
-            ' Attributes(...) return Nothing, and .Value then throws. Pos is not read here and
-            ' stays Nothing.
+            ' ID is read as an attribute and every other value as a child element, as ErstelleNod
+            ' writes them. A missing one makes the lookup return Nothing, and the access then
+            ' throws. Pos is not read here and stays Nothing.
             ID = adkNod.Attributes("ID").Value.ToString
-            Vorname = adkNod.Attributes("Vorname").Value.ToString
-            Vorname2 = adkNod.Attributes("altVorname").Value.ToString
-            Nachname = adkNod.Attributes("Nachname").Value.ToString
-            Angezeigtername = adkNod.Attributes("Angezeigtername").Value.ToString
-            Anrede = adkNod.Attributes("Anrede").Value.ToString
-            Titel = adkNod.Attributes("Titel").Value.ToString
-            Geburtsdatum = adkNod.Attributes("Geburtsdatum").Value.ToString
-            Firma = adkNod.Attributes("Firma").Value.ToString
-            Strasse = adkNod.Attributes("Strasse").Value.ToString
-            PLZ = adkNod.Attributes("PLZ").Value.ToString
-            Ort = adkNod.Attributes("Ort").Value.ToString
-            Bundesland = adkNod.Attributes("Bundesland").Value.ToString
-            Land = adkNod.Attributes("Land").Value.ToString
-            Website = adkNod.Attributes("Website").Value.ToString
-            GeschäftlichTel = adkNod.Attributes("GeschäftlichTel").Value.ToString
-            MobilTel = adkNod.Attributes("MobilTel").Value.ToString
-            PrivatTel = adkNod.Attributes("PrivatTel").Value.ToString
-            VoIPnummer = adkNod.Attributes("VoIPNummer").Value.ToString
-            VoIPadresse = adkNod.Attributes("VoIPAdresse").Value.ToString
-            LokaleNebenstelle = adkNod.Attributes("Lokalenebenstelle").Value.ToString
-            Email = adkNod.Attributes("eMail").Value.ToString
-            Email2 = adkNod.Attributes("alteMail").Value.ToString
-            Fax = adkNod.Attributes("Fax").Value.ToString
-            Fax2 = adkNod.Attributes("altFax").Value.ToString
-            VoiceBox = adkNod.Attributes("VoiceBox").Value.ToString
-            SmsPager = adkNod.Attributes("SmsPager").Value.ToString
-            Zusatz = adkNod.Attributes("Zusatz").Value.ToString
-            Bild = adkNod.Attributes("Bild").Value.ToString
+            Vorname = adkNod("Vorname").InnerText
+            Vorname2 = adkNod("altVorname").InnerText
+            Nachname = adkNod("Nachname").InnerText
+            Angezeigtername = adkNod("Angezeigtername").InnerText
+            Anrede = adkNod("Anrede").InnerText
+            Titel = adkNod("Titel").InnerText
+            Geburtsdatum = adkNod("Geburtsdatum").InnerText
+            Firma = adkNod("Firma").InnerText
+            Strasse = adkNod("Strasse").InnerText
+            PLZ = adkNod("PLZ").InnerText
+            Ort = adkNod("Ort").InnerText
+            Bundesland = adkNod("Bundesland").InnerText
+            Land = adkNod("Land").InnerText
+            Website = adkNod("Website").InnerText
+            GeschäftlichTel = adkNod("GeschäftlichTel").InnerText
+            MobilTel = adkNod("MobilTel").InnerText
+            PrivatTel = adkNod("PrivatTel").InnerText
+            VoIPnummer = adkNod("VoIPNummer").InnerText
+            VoIPadresse = adkNod("VoIPAdresse").InnerText
+            LokaleNebenstelle = adkNod("Lokalenebenstelle").InnerText
+            Email = adkNod("eMail").InnerText
+            Email2 = adkNod("alteMail").InnerText
+            Fax = adkNod("Fax").InnerText
+            Fax2 = adkNod("altFax").InnerText
+            VoiceBox = adkNod("VoiceBox").InnerText
+            SmsPager = adkNod("SmsPager").InnerText
+            Zusatz = adkNod("Zusatz").InnerText
+            Bild = adkNod("Bild").InnerText
             .Clone()
             GC.Collect()
         End With
@@ -567,7 +567,7 @@ Public Class Adresskarte1
         irgendwasdoof = xmlDoc.CreateElement("Titel")
         irgendwasdoof.InnerText = Titel
         adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Gebutsdatum")
+        irgendwasdoof = xmlDoc.CreateElement("Geburtsdatum")
         irgendwasdoof.InnerText = Geburtsdatum
         adkNod.AppendChild(irgendwasdoof)
         irgendwasdoof = xmlDoc.CreateElement("Firma")
@@ -662,7 +662,7 @@ Public Class Adresskarte1
         irgendwasdoof = xmlDoc.CreateElement("Titel")
         irgendwasdoof.InnerText = Titel
         adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Gebutsdatum")
+        irgendwasdoof = xmlDoc.CreateElement("Geburtsdatum")
         irgendwasdoof.InnerText = Geburtsdatum
         adkNod.AppendChild(irgendwasdoof)
         irgendwasdoof = xmlDoc.CreateElement("Firma")
@@ -769,9 +769,8 @@ Public Class Adresskarte1
                 _SuchKat = kat3
             End If
         End If
-        ' False only when the best score is exactly 10. Every other score, including 100, returns
-        ' True.
-        If Not _SuchKat = 10 Then
+        ' False only when the best score is 100, which means no match.
+        If Not _SuchKat = 100 Then
             Return True
         Else
             Return False
@@ -801,23 +800,21 @@ Public Class Adresskarte1
             If nummer1 = "" Or nummer2 = "" Then
                 Return 100
             End If
-            ' One number is a prefix of the other. For example, stored "030123" and incoming
-            ' "0301234567" give 10 - 6 + 1 = 5, and identical numbers give 1. If the stored number
-            ' is the longer one, the score drops to 0 or below. Stored "0301234567" and incoming
-            ' "030123" give -3, which wins the minimum in sucheNummer.
+            ' One number is a prefix of the other, and the score counts the digits the shorter one
+            ' lacks, plus 1. For example, stored "030123" and incoming "0301234567" give
+            ' 10 - 6 + 1 = 5, either way round, and identical numbers give 1. A prefix is the
+            ' smaller string, so the string comparison tells which number is shorter.
             If CheckNummern(nummer1, nummer2) = 0 Then
                 If nummer1 < nummer2 Then
                     Return nummer2.Length - nummer1.Length + 1
                 Else
-                    Return nummer2.Length - nummer1.Length + 1
+                    Return nummer1.Length - nummer2.Length + 1
                 End If
             ElseIf CheckNummern(nummer1, nummer2) > 0 Then
-                ' One number appears inside the other but not at the start. If the stored number
-                ' is inside the incoming one, this counts the digits after it plus 1. For example,
-                ' "301234" inside "03012345" gives 8 - 1 - 6 + 1 = 2. If the incoming number is
-                ' the shorter one, IndexOf returns -1 and the result is incoming length - stored
-                ' length + 2. For example, "1234" inside "0301234" gives -1.
-                Return nummer2.Length - nummer2.IndexOf(nummer1) - nummer1.Length + 1
+                ' One number appears inside the other but not at the start. This counts the digits
+                ' of the longer one after the shorter, plus 1, either way round. For example,
+                ' "301234" inside "03012345" gives 8 - 1 - 6 + 1 = 2.
+                Return Math.Abs(nummer1.Length - nummer2.Length) - CheckNummern(nummer1, nummer2) + 1
             Else
                 ' There is no containment. The checks retry with trailing digits cut from either
                 ' side, and the first success decides the score. For example, stored "03012345"

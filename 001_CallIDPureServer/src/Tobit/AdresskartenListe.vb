@@ -28,6 +28,7 @@ Public Class AdressKartenListe
             AddressBook = Archiv.AddressBook()
             For i = 0 To Archiv.AddressBook.Count - 1
                 Msg2Objekt = AddressBook.Archive.GetArchiveEntryByID(i)
+                xClass = New Call_ID_Pure_Server.Tobit.AdressKarte
                 xClass.LeseAdresse(Msg2Objekt)
                 _AdressKarten.Add(xClass)
             Next i

@@ -166,7 +166,8 @@ Namespace Xmlerweiterung
         ''' <remarks></remarks>
         Public Shared Sub AllesLöschen()
             ' This empties the document in memory only; the file changes when Speichern runs.
-            _xmlDoc.RemoveAll()
+            ' Before the first Öffnen there is no document and nothing to empty.
+            If Not _xmlDoc Is Nothing Then _xmlDoc.RemoveAll()
         End Sub
         ''' <summary>
         ''' Speichern zu XML Datei
