@@ -28,8 +28,9 @@ Public Class ProgrammTests
         File.WriteAllText(Path.Combine(P.Tapi, "23~a"), "5")
         Assert.True(Programm.Warten(Function() Not File.Exists(Path.Combine(P.Tapi, "23~a")), 15), "23~a bleibt liegen.")
         P.Schließen()
-        Assert.Single(File.ReadAllLines(Log), Function(z) z.EndsWith(" Anruf von 0301234567 für MSN 21"))
-        Assert.Contains(File.ReadAllLines(Log), Function(z) z.EndsWith(" Anruf von 0 für MSN 23"))
+        Dim Zeilen As String() = File.ReadAllLines(Log)
+        Assert.Single(Zeilen, Function(z) z.EndsWith(" Anruf von 0301234567 für MSN 21"))
+        Assert.Contains(Zeilen, Function(z) z.EndsWith(" Anruf von 0 für MSN 23"))
     End Sub
 
     <Fact>

@@ -15,7 +15,7 @@ Public Class AdressKartenListe
     Public Sub AdressbuchEinlesen(ByVal UncPfadAdressbuch As String)
         'liest alle Adressen aus den Adressbüchern in eine Collection
         Dim Msg2Objekt As DvApi32.MessageItem2
-        Dim xClass As New Call_ID_Pure_Server.Tobit.AdressKarte
+        Dim xClass As Call_ID_Pure_Server.Tobit.AdressKarte
         Dim ADB As DvApi32.Account
         Try
             Dim David As DvApi32.DavidAPI = CreateObject("DVOBJAPILib.DvISEAPI", "")
