@@ -49,7 +49,7 @@ Public Class Form1
             Dim Reader As New StreamReader(Files(durchlauf))
 
             Dim Rufnummer As String                                                 'Nummer die gewählt wird
-            Dim Rufnummer2 As String
+            Dim Dateiname As String
             Dim MSN() As String
 
             Rufnummer = Reader.ReadLine
@@ -80,8 +80,8 @@ Public Class Form1
             ' The MSN is the part of the file name before the first "~". "...\Tapi\21~x" gives
             ' "21"; a name without "~" is used whole.
             MSN = Files(durchlauf).Split("\"c, "/"c)
-            Rufnummer2 = MSN(MSN.Length - 1)
-            MSN = Rufnummer2.Split("~")
+            Dateiname = MSN(MSN.Length - 1)
+            MSN = Dateiname.Split("~")
 
             ' The file is deleted whether or not the number counts as new. Only new numbers are
             ' looked up and logged.
@@ -123,11 +123,11 @@ Public Class Form1
             ' The Tapi folder is taken from the parent of the global archive:
             ' "\\srv\David\archive" gives "\\srv\David\Clients\Windows\Tapi\". If the logon fails,
             ' tbTapiPfad keeps its designer text.
-            Dim David As DvApi32.DavidAPI = CType(CreateObject("DVOBJAPILib.DvISEAPI"), DvApi32.DavidAPI)
+            Dim David As DvApi32.DavidAPI = CreateObject("DVOBJAPILib.DvISEAPI")
             Dim Account As DvApi32.Account
             David.LoginOptions = DvLoginOptions.dvOptionsShowLocationsDialog
             Account = David.Logon
-            Dim ADAvidUser As DvApi32.User = Account.User
+            Dim DavidUser As DvApi32.User = Account.User
             Dim Archive As DvApi32.Archive
             Archive = Account.GetSpecialArchive(DvArchiveTypes.dvArchiveTypeGlobal)
             PfadString = My.Computer.FileSystem.GetParentPath(Archive.FullPath)
@@ -158,13 +158,13 @@ Public Class Form1
         End If
 
         'Unnötige Ordner Löschen die übrig sind
-        Dim StringArray() As String
+        Dim Pfadteile() As String
         Try
             ' Subfolders are named by number, and those above the licensed user count are removed.
             ' A folder name that isn't a number ends the loop for the remaining folders.
             For Each Ordner As String In System.IO.Directory.GetDirectories(tbTapiPfad.Text & "Call-ID Pure\")
-                StringArray = Ordner.Split("\"c, "/"c)
-                If CInt(StringArray(StringArray.Length - 1)) > CInt(lUser.Text) Then
+                Pfadteile = Ordner.Split("\"c, "/"c)
+                If CInt(Pfadteile(Pfadteile.Length - 1)) > CInt(lUser.Text) Then
                     System.IO.Directory.Delete(Ordner, True)
                 End If
             Next
@@ -248,8 +248,7 @@ Public Class Form1
                 AdressBuchListeInArbeit.Add(New Tobit.Adressbuch(CStr(Pfadliste(i))))
                 ' A result of False means this address book was only partly read. The user and
                 ' password are stored encrypted in the config.
-                Dim myAdressq As Object = AdressBuchListeInArbeit(i).AdressenAuslesen(lDavidRoot.Text, config.entschlüsseln(config.GetValue("User")), config.entschlüsseln(config.GetValue("Pw")))
-                If myAdressq = False Then
+                If AdressBuchListeInArbeit(i).AdressenAuslesen(lDavidRoot.Text, config.entschlüsseln(config.GetValue("User")), config.entschlüsseln(config.GetValue("Pw"))) = False Then
                     lbHistory.BeginInvoke(New Action(Of Integer, Object)(AddressOf lbHistory.Items.Insert), 0, Now() & " ----- Adressbuch Nummer " & i & " konnte nicht komplett ausgelesen werden -----")
                 End If
                 GC.Collect()
@@ -257,7 +256,7 @@ Public Class Form1
 
             ' The books are read into a separate list and swapped in at once, so sucheNummer keeps
             ' using the previous list during a reload.
-            AdressbuchListe = CType(AdressBuchListeInArbeit.Clone, ArrayList)
+            AdressbuchListe = AdressBuchListeInArbeit.Clone
             AdressBuchListeInArbeit.Clear()
             System.GC.Collect()
             AdressbuchAnzahl = 0
@@ -319,7 +318,7 @@ Public Class Form1
 
     End Sub
 
-    Private Sub XpButton3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDienstStop.Click
+    Private Sub btnDienstStop_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDienstStop.Click
         tDatencheck.Enabled = False
         Adressenaktuallisieren.Abort()
 
@@ -341,22 +340,22 @@ Public Class Form1
     End Sub
 
     Public Sub sucheNummer(ByVal Nummer As String, ByVal Nebenstelle As String)
-        Dim AdressKartenZEiler As Integer
-        Dim AdressKarten As Tobit.Adressbuch
+        Dim AdressbuchZähler As Integer
+        Dim LeeresAdressbuch As Tobit.Adressbuch
 
         System.IO.Directory.CreateDirectory(tbTapiPfad.Text & "Call-ID Pure")
 
         ' The first address book whose sucheNummerAL returns True ends the search. If none
         ' matches, an empty Adressbuch is called with the last argument True.
-        For AdressKartenZEiler = 0 To AdressbuchListe.Count - 1
-            If AdressbuchListe(AdressKartenZEiler).sucheNummerAL(Nummer, Nebenstelle, tbTapiPfad.Text & "Call-ID Pure", lUser.Text, False) Then
+        For AdressbuchZähler = 0 To AdressbuchListe.Count - 1
+            If AdressbuchListe(AdressbuchZähler).sucheNummerAL(Nummer, Nebenstelle, tbTapiPfad.Text & "Call-ID Pure", lUser.Text, False) Then
                 GC.Collect()
                 Exit Sub
             End If
 
         Next
-        AdressKarten = New Tobit.Adressbuch
-        AdressKarten.sucheNummerAL(Nummer, Nebenstelle, tbTapiPfad.Text & "Call-ID Pure", CInt(lUser.Text), True)
+        LeeresAdressbuch = New Tobit.Adressbuch
+        LeeresAdressbuch.sucheNummerAL(Nummer, Nebenstelle, tbTapiPfad.Text & "Call-ID Pure", CInt(lUser.Text), True)
 
     End Sub
 
@@ -384,11 +383,11 @@ Public Class Form1
         End Try
 
         'Unnötige Ordner Löschen die übrig sind
-        Dim StringArray2() As String
+        Dim Pfadteile() As String
         Try
             For Each Ordner As String In System.IO.Directory.GetDirectories(tbTapiPfad.Text & "Call-ID Pure\")
-                StringArray2 = Ordner.Split("\"c, "/"c)
-                If CInt(StringArray2(StringArray2.Length - 1)) > CInt(lUser.Text) Then
+                Pfadteile = Ordner.Split("\"c, "/"c)
+                If CInt(Pfadteile(Pfadteile.Length - 1)) > CInt(lUser.Text) Then
                     System.IO.Directory.Delete(Ordner, True)
                 End If
             Next
