@@ -546,93 +546,93 @@ Public Class Adresskarte1
     ''' </summary>
     Public Function ErstelleNod(ByVal xmlDoc As System.Xml.XmlDocument) As XmlNode
         Dim adkNod As XmlElement
-        Dim irgendwasdoof As XmlElement
+        Dim Element As XmlElement
         adkNod = xmlDoc.CreateElement("Adresskarte")
         adkNod.SetAttribute("ID", _ID)
-        irgendwasdoof = xmlDoc.CreateElement("Vorname")
-        irgendwasdoof.InnerText = Vorname
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("altVorname")
-        irgendwasdoof.InnerText = Vorname2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Nachname")
-        irgendwasdoof.InnerText = Nachname
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Angezeigtername")
-        irgendwasdoof.InnerText = Angezeigtername
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Anrede")
-        irgendwasdoof.InnerText = Anrede
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Titel")
-        irgendwasdoof.InnerText = Titel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Geburtsdatum")
-        irgendwasdoof.InnerText = Geburtsdatum
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Firma")
-        irgendwasdoof.InnerText = Firma
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Strasse")
-        irgendwasdoof.InnerText = Strasse
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("PLZ")
-        irgendwasdoof.InnerText = PLZ
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Ort")
-        irgendwasdoof.InnerText = Ort
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Bundesland")
-        irgendwasdoof.InnerText = Bundesland
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Land")
-        irgendwasdoof.InnerText = Land
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Website")
-        irgendwasdoof.InnerText = Website
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("GeschäftlichTel")
-        irgendwasdoof.InnerText = GeschäftlichTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("MobilTel")
-        irgendwasdoof.InnerText = MobilTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("PrivatTel")
-        irgendwasdoof.InnerText = PrivatTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoIPNummer")
-        irgendwasdoof.InnerText = VoIPnummer
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoIPAdresse")
-        irgendwasdoof.InnerText = VoIPadresse
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Lokalenebenstelle")
-        irgendwasdoof.InnerText = LokaleNebenstelle
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("eMail")
-        irgendwasdoof.InnerText = Email
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("alteMail")
-        irgendwasdoof.InnerText = Email2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Fax")
-        irgendwasdoof.InnerText = Fax
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("altFax")
-        irgendwasdoof.InnerText = Fax2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoiceBox")
-        irgendwasdoof.InnerText = VoiceBox
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("SmsPager")
-        irgendwasdoof.InnerText = SmsPager
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Zusatz")
-        irgendwasdoof.InnerText = Zusatz
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Bild")
-        irgendwasdoof.InnerText = Bild
-        adkNod.AppendChild(irgendwasdoof)
+        Element = xmlDoc.CreateElement("Vorname")
+        Element.InnerText = Vorname
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("altVorname")
+        Element.InnerText = Vorname2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Nachname")
+        Element.InnerText = Nachname
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Angezeigtername")
+        Element.InnerText = Angezeigtername
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Anrede")
+        Element.InnerText = Anrede
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Titel")
+        Element.InnerText = Titel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Geburtsdatum")
+        Element.InnerText = Geburtsdatum
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Firma")
+        Element.InnerText = Firma
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Strasse")
+        Element.InnerText = Strasse
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("PLZ")
+        Element.InnerText = PLZ
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Ort")
+        Element.InnerText = Ort
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Bundesland")
+        Element.InnerText = Bundesland
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Land")
+        Element.InnerText = Land
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Website")
+        Element.InnerText = Website
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("GeschäftlichTel")
+        Element.InnerText = GeschäftlichTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("MobilTel")
+        Element.InnerText = MobilTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("PrivatTel")
+        Element.InnerText = PrivatTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoIPNummer")
+        Element.InnerText = VoIPnummer
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoIPAdresse")
+        Element.InnerText = VoIPadresse
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Lokalenebenstelle")
+        Element.InnerText = LokaleNebenstelle
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("eMail")
+        Element.InnerText = Email
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("alteMail")
+        Element.InnerText = Email2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Fax")
+        Element.InnerText = Fax
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("altFax")
+        Element.InnerText = Fax2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoiceBox")
+        Element.InnerText = VoiceBox
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("SmsPager")
+        Element.InnerText = SmsPager
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Zusatz")
+        Element.InnerText = Zusatz
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Bild")
+        Element.InnerText = Bild
+        adkNod.AppendChild(Element)
         Return adkNod
     End Function
     ''' <summary>
@@ -641,99 +641,99 @@ Public Class Adresskarte1
     ''' </summary>
     Public Function ErstelleNod(ByVal xmlDoc As System.Xml.XmlDocument, ByVal Nummer As String) As XmlNode
         Dim adkNod As XmlElement
-        Dim irgendwasdoof As XmlElement
+        Dim Element As XmlElement
         adkNod = xmlDoc.CreateElement("Adresskarte")
         adkNod.SetAttribute("ID", _ID)
-        irgendwasdoof = xmlDoc.CreateElement("Vorname")
-        irgendwasdoof.InnerText = Vorname
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("altVorname")
-        irgendwasdoof.InnerText = Vorname2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Nachname")
-        irgendwasdoof.InnerText = Nachname
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Angezeigtername")
-        irgendwasdoof.InnerText = Angezeigtername
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Anrede")
-        irgendwasdoof.InnerText = Anrede
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Titel")
-        irgendwasdoof.InnerText = Titel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Geburtsdatum")
-        irgendwasdoof.InnerText = Geburtsdatum
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Firma")
-        irgendwasdoof.InnerText = Firma
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Strasse")
-        irgendwasdoof.InnerText = Strasse
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("PLZ")
-        irgendwasdoof.InnerText = PLZ
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Ort")
-        irgendwasdoof.InnerText = Ort
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Bundesland")
-        irgendwasdoof.InnerText = Bundesland
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Land")
-        irgendwasdoof.InnerText = Land
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Website")
-        irgendwasdoof.InnerText = Website
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("GeschäftlichTel")
-        irgendwasdoof.InnerText = GeschäftlichTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("MobilTel")
-        irgendwasdoof.InnerText = MobilTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("PrivatTel")
-        irgendwasdoof.InnerText = PrivatTel
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoIPNummer")
-        irgendwasdoof.InnerText = VoIPnummer
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoIPAdresse")
-        irgendwasdoof.InnerText = VoIPadresse
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Lokalenebenstelle")
-        irgendwasdoof.InnerText = LokaleNebenstelle
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("eMail")
-        irgendwasdoof.InnerText = Email
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("alteMail")
-        irgendwasdoof.InnerText = Email2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Fax")
-        irgendwasdoof.InnerText = Fax
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("altFax")
-        irgendwasdoof.InnerText = Fax2
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("VoiceBox")
-        irgendwasdoof.InnerText = VoiceBox
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("SmsPager")
-        irgendwasdoof.InnerText = SmsPager
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Zusatz")
-        irgendwasdoof.InnerText = Zusatz
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Bild")
-        irgendwasdoof.InnerText = Bild
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("Pos")
-        irgendwasdoof.InnerText = Pos
-        adkNod.AppendChild(irgendwasdoof)
-        irgendwasdoof = xmlDoc.CreateElement("RufendeNr")
-        irgendwasdoof.InnerText = Nummer
-        adkNod.AppendChild(irgendwasdoof)
+        Element = xmlDoc.CreateElement("Vorname")
+        Element.InnerText = Vorname
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("altVorname")
+        Element.InnerText = Vorname2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Nachname")
+        Element.InnerText = Nachname
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Angezeigtername")
+        Element.InnerText = Angezeigtername
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Anrede")
+        Element.InnerText = Anrede
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Titel")
+        Element.InnerText = Titel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Geburtsdatum")
+        Element.InnerText = Geburtsdatum
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Firma")
+        Element.InnerText = Firma
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Strasse")
+        Element.InnerText = Strasse
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("PLZ")
+        Element.InnerText = PLZ
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Ort")
+        Element.InnerText = Ort
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Bundesland")
+        Element.InnerText = Bundesland
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Land")
+        Element.InnerText = Land
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Website")
+        Element.InnerText = Website
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("GeschäftlichTel")
+        Element.InnerText = GeschäftlichTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("MobilTel")
+        Element.InnerText = MobilTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("PrivatTel")
+        Element.InnerText = PrivatTel
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoIPNummer")
+        Element.InnerText = VoIPnummer
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoIPAdresse")
+        Element.InnerText = VoIPadresse
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Lokalenebenstelle")
+        Element.InnerText = LokaleNebenstelle
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("eMail")
+        Element.InnerText = Email
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("alteMail")
+        Element.InnerText = Email2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Fax")
+        Element.InnerText = Fax
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("altFax")
+        Element.InnerText = Fax2
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("VoiceBox")
+        Element.InnerText = VoiceBox
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("SmsPager")
+        Element.InnerText = SmsPager
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Zusatz")
+        Element.InnerText = Zusatz
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Bild")
+        Element.InnerText = Bild
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("Pos")
+        Element.InnerText = Pos
+        adkNod.AppendChild(Element)
+        Element = xmlDoc.CreateElement("RufendeNr")
+        Element.InnerText = Nummer
+        adkNod.AppendChild(Element)
         Return adkNod
     End Function
 #End Region
