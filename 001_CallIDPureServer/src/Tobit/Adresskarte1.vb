@@ -338,126 +338,71 @@ Public Class Adresskarte1
     ''' through the filtering setters.
     ''' </summary>
     Public Sub New(ByVal Item As DvApi32.MessageItem2)
-        Dim File As Field
-
-        File = Item.Fields(MessageItem2.Msg2Fields.FileName)
-        ID = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
-        Vorname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial)
-        Vorname2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
-        Nachname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.ShowName)
-        Angezeigtername = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Salutation)
-        Anrede = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Title)
-        Titel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth)
-        Geburtsdatum = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Company)
-        Firma = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Street)
-        Strasse = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
-        PLZ = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.City)
-        Ort = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.State)
-        Bundesland = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Country)
-        Land = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.WebSite)
-        Website = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice)
-        GeschäftlichTel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile)
-        MobilTel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate)
-        PrivatTel = File.Value
+        ID = Item.Fields(MessageItem2.Msg2Fields.FileName).Value
+        Vorname = Item.Fields(MessageItem2.Msg2Fields.FirstName).Value
+        Vorname2 = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial).Value
+        Nachname = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
+        Angezeigtername = Item.Fields(MessageItem2.Msg2Fields.ShowName).Value
+        Anrede = Item.Fields(MessageItem2.Msg2Fields.Salutation).Value
+        Titel = Item.Fields(MessageItem2.Msg2Fields.Title).Value
+        Geburtsdatum = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth).Value
+        Firma = Item.Fields(MessageItem2.Msg2Fields.Company).Value
+        Strasse = Item.Fields(MessageItem2.Msg2Fields.Street).Value
+        PLZ = Item.Fields(MessageItem2.Msg2Fields.PostalCode).Value
+        Ort = Item.Fields(MessageItem2.Msg2Fields.City).Value
+        Bundesland = Item.Fields(MessageItem2.Msg2Fields.State).Value
+        Land = Item.Fields(MessageItem2.Msg2Fields.Country).Value
+        Website = Item.Fields(MessageItem2.Msg2Fields.WebSite).Value
+        GeschäftlichTel = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice).Value
+        MobilTel = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile).Value
+        PrivatTel = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate).Value
         ' These values are not read from the entry. They are set to "" so they are not left as
         ' Nothing.
         LokaleNebenstelle = ""
         VoIPnummer = ""
         VoIPadresse = ""
-        File = Item.Fields(MessageItem2.Msg2Fields.eMail)
-        Email = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.eMail2)
-        Email2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber)
-        Fax = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2)
-        Fax2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.VoiceBox)
-        VoiceBox = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.SMSNumber)
-        SmsPager = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Notes)
-        Zusatz = File.Value
+        Email = Item.Fields(MessageItem2.Msg2Fields.eMail).Value
+        Email2 = Item.Fields(MessageItem2.Msg2Fields.eMail2).Value
+        Fax = Item.Fields(MessageItem2.Msg2Fields.FaxNumber).Value
+        Fax2 = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2).Value
+        VoiceBox = Item.Fields(MessageItem2.Msg2Fields.VoiceBox).Value
+        SmsPager = Item.Fields(MessageItem2.Msg2Fields.SMSNumber).Value
+        Zusatz = Item.Fields(MessageItem2.Msg2Fields.Notes).Value
     End Sub
     ''' <summary>
     ''' Same field mapping as the constructor above, plus Pos from the record number and a picture
     ''' path taken from the first attachment.
     ''' </summary>
     Public Sub New(ByVal Item As DvApi32.MessageItem2, ByVal Adresse As Address, ByVal DavidRoot As String)
-        Dim File As Field
-
-        File = Item.Fields(MessageItem2.Msg2Fields.FileName)
-        ID = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FirstName)
-        Vorname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial)
-        Vorname2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.LastName)
-        Nachname = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.ShowName)
-        Angezeigtername = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Salutation)
-        Anrede = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Title)
-        Titel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth)
-        Geburtsdatum = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Company)
-        Firma = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Street)
-        Strasse = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PostalCode)
-        PLZ = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.City)
-        Ort = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.State)
-        Bundesland = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Country)
-        Land = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.WebSite)
-        Website = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice)
-        GeschäftlichTel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile)
-        MobilTel = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate)
-        PrivatTel = File.Value
+        ID = Item.Fields(MessageItem2.Msg2Fields.FileName).Value
+        Vorname = Item.Fields(MessageItem2.Msg2Fields.FirstName).Value
+        Vorname2 = Item.Fields(MessageItem2.Msg2Fields.MiddleInitial).Value
+        Nachname = Item.Fields(MessageItem2.Msg2Fields.LastName).Value
+        Angezeigtername = Item.Fields(MessageItem2.Msg2Fields.ShowName).Value
+        Anrede = Item.Fields(MessageItem2.Msg2Fields.Salutation).Value
+        Titel = Item.Fields(MessageItem2.Msg2Fields.Title).Value
+        Geburtsdatum = Item.Fields(MessageItem2.Msg2Fields.DayOfBirth).Value
+        Firma = Item.Fields(MessageItem2.Msg2Fields.Company).Value
+        Strasse = Item.Fields(MessageItem2.Msg2Fields.Street).Value
+        PLZ = Item.Fields(MessageItem2.Msg2Fields.PostalCode).Value
+        Ort = Item.Fields(MessageItem2.Msg2Fields.City).Value
+        Bundesland = Item.Fields(MessageItem2.Msg2Fields.State).Value
+        Land = Item.Fields(MessageItem2.Msg2Fields.Country).Value
+        Website = Item.Fields(MessageItem2.Msg2Fields.WebSite).Value
+        GeschäftlichTel = Item.Fields(MessageItem2.Msg2Fields.PhoneOffice).Value
+        MobilTel = Item.Fields(MessageItem2.Msg2Fields.PhoneMobile).Value
+        PrivatTel = Item.Fields(MessageItem2.Msg2Fields.PhonePrivate).Value
         LokaleNebenstelle = ""
         VoIPnummer = ""
         VoIPadresse = ""
-        File = Item.Fields(MessageItem2.Msg2Fields.eMail)
-        Email = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.eMail2)
-        Email2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber)
-        Fax = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2)
-        Fax2 = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.VoiceBox)
-        VoiceBox = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.SMSNumber)
-        SmsPager = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.Notes)
-        Zusatz = File.Value
-        File = Item.Fields(MessageItem2.Msg2Fields.RecNo)
-        Pos = File.Value
+        Email = Item.Fields(MessageItem2.Msg2Fields.eMail).Value
+        Email2 = Item.Fields(MessageItem2.Msg2Fields.eMail2).Value
+        Fax = Item.Fields(MessageItem2.Msg2Fields.FaxNumber).Value
+        Fax2 = Item.Fields(MessageItem2.Msg2Fields.FaxNumber2).Value
+        VoiceBox = Item.Fields(MessageItem2.Msg2Fields.VoiceBox).Value
+        SmsPager = Item.Fields(MessageItem2.Msg2Fields.SMSNumber).Value
+        Zusatz = Item.Fields(MessageItem2.Msg2Fields.Notes).Value
+        Pos = Item.Fields(MessageItem2.Msg2Fields.RecNo).Value
         ' Any failure while reading attachments is swallowed. Bild then keeps whatever value it
         ' had reached, and the rest of the contact is still built.
         Try
@@ -532,7 +477,6 @@ Public Class Adresskarte1
             SmsPager = adkNod("SmsPager").InnerText
             Zusatz = adkNod("Zusatz").InnerText
             Bild = adkNod("Bild").InnerText
-            .Clone()
             GC.Collect()
         End With
 
