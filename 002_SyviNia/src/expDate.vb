@@ -240,14 +240,12 @@ Public Class expDate
         i1 = 7 - (g - n) Mod 7
         k = g + i1 - 1
         Dim datum As String = "01.03." & x
-        datum = CDate(datum)
         Dim daDatum As Date
         Dim daD As Double
 
         ' The year string only parses if the current culture reads day.month.year.
         daDatum = CDate(datum)
-        daD = CDbl(daDatum.ToOADate)
-        daD = CDbl(daDatum.ToOADate)
+        daD = daDatum.ToOADate
         ' OLE Automation dates count whole days, so adding k moves k calendar days and keeps
         ' midnight.
         daD = daD + k
