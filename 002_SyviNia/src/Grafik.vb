@@ -45,8 +45,7 @@ Public Class Grafik
         ' Windows treats the press as a click on that window's caption and starts a move. Call it
         ' from MouseDown; Objekt needs a Handle property.
         ReleaseCapture()
-        Dim R As Long
-        R = SendMessage(Objekt.Handle.ToInt32, WM_NCLBUTTONDOWN, HTCAPTION, 0&)
+        SendMessage(Objekt.Handle.ToInt32, WM_NCLBUTTONDOWN, HTCAPTION, 0&)
     End Sub
 
 #End Region
