@@ -15,7 +15,7 @@ Public Class AdressKartenListe
     Public Sub AdressbuchEinlesen(ByVal UncPfadAdressbuch As String)
         'liest alle Adressen aus den Adressbüchern in eine Collection
         Dim Msg2Objekt As DvApi32.MessageItem2
-        Dim xClass As Call_ID_Pure_Server.Tobit.AdressKarte
+        Dim Karte As Call_ID_Pure_Server.Tobit.AdressKarte
         Dim ADB As DvApi32.Account
         Try
             Dim David As DvApi32.DavidAPI = CreateObject("DVOBJAPILib.DvISEAPI", "")
@@ -28,9 +28,9 @@ Public Class AdressKartenListe
             AddressBook = Archiv.AddressBook()
             For i = 0 To Archiv.AddressBook.Count - 1
                 Msg2Objekt = AddressBook.Archive.GetArchiveEntryByID(i)
-                xClass = New Call_ID_Pure_Server.Tobit.AdressKarte
-                xClass.LeseAdresse(Msg2Objekt)
-                _AdressKarten.Add(xClass)
+                Karte = New Call_ID_Pure_Server.Tobit.AdressKarte
+                Karte.LeseAdresse(Msg2Objekt)
+                _AdressKarten.Add(Karte)
             Next i
             ADB.Logoff()
         Catch ex As Exception
@@ -45,9 +45,9 @@ Public Class AdressKartenListe
     End Sub
     Public Sub AdressKarteEinlesen(ByVal Msg2Objekt As DvApi32.MessageItem2)
         'Lädt eine neue Adresskarte der Liste hinzu
-        Dim xClass As New Call_ID_Pure_Server.Tobit.AdressKarte
-        xClass.LeseAdresse(Msg2Objekt)
-        _AdressKarten.Add(xClass)
+        Dim Karte As New Call_ID_Pure_Server.Tobit.AdressKarte
+        Karte.LeseAdresse(Msg2Objekt)
+        _AdressKarten.Add(Karte)
     End Sub
 
     'Funktionen
